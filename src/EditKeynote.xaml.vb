@@ -1,0 +1,144 @@
+Imports System.ComponentModel
+Imports System.Windows
+Imports System.Windows.Controls
+
+Class EditKeynote
+
+    Private _KeynoteData As EditKeynoteData
+    Private _passedinNumber As String = ""
+    Private _okBtnClicked As Boolean = False
+
+    Private Sub Button_Click(sender As Object, e As RoutedEventArgs)
+        _okBtnClicked = True
+        Me.Close()
+    End Sub
+
+    Private Sub Button_Click_1(sender As Object, e As RoutedEventArgs)
+        _KeynoteData = Nothing
+        Me.Close()
+    End Sub
+
+    Public Function editKeynote(kd As EditKeynoteData) As EditKeynoteData
+        _KeynoteData = kd
+        If kd.isAddKeynote = False Then
+            If kd.isCustomKN = True Then
+                Me.Title = "Edit Project Keynote"
+                txtKeynoteNo.IsEnabled = True
+                DetailNote.IsEnabled = False
+                _passedinNumber = kd.KeynoteNumber
+            Else
+                If kd.isClaus = True Then
+                    Me.Title = "Edit CBI Keynote"
+                    txtKeynoteNo.IsEnabled = False
+                    KeynoteNote.IsEnabled = False
+                    DetailNote.IsEnabled = True
+                Else
+                    'standard keynotes
+                    txtKeynoteNo.IsEnabled = False
+                    Me.Title = "Edit Keynote"
+                End If
+            End If
+        Else
+            If kd.isCustomKN = True Then
+                Me.Title = "Add Project Keynote"
+                txtKeynoteNo.IsEnabled = True
+                btnOK.IsEnabled = False
+                DetailNote.IsEnabled = False
+                _passedinNumber = kd.KeynoteNumber
+            Else
+                txtKeynoteNo.IsEnabled = False
+                Me.Title = "Add Keynote"
+            End If
+        End If
+
+        txtKeynoteNo.Text = kd.KeynoteNumber
+        KeynoteNote.Text = kd.KeynoteText
+        DetailNote.Text = kd.KeynoteText2
+        AddHandler KeynoteNote.TextChanged, AddressOf KeynoteNote_TextChanged
+        AddHandler DetailNote.TextChanged, AddressOf DetailNote_TextChanged
+        If kd.isCustomKN = True Then AddHandler txtKeynoteNo.TextChanged, AddressOf KeynoteNo_TextChanged
+        Me.ShowDialog()
+        Return _KeynoteData
+    End Function
+
+
+#Region " text box event handlers "
+    Private Sub KeynoteNote_TextChanged(sender As Object, e As TextChangedEventArgs)
+        RemoveHandler KeynoteNote.TextChanged, AddressOf KeynoteNote_TextChanged
+        If KeynoteNote.Text <> "" And txtKeynoteNo.Text <> "" Then btnOK.IsEnabled = True
+        Dim selStart As Integer = KeynoteNote.SelectionStart
+        Dim selLen As Integer = KeynoteNote.SelectionLength
+        KeynoteNote.Text = CStr(SharedCode.formatCaseString(KeynoteNote.Text))
+        KeynoteNote.SelectionStart = selStart
+        KeynoteNote.SelectionLength = selLen
+        KeynoteNote.ToolTip = KeynoteNote.Text
+        _KeynoteData.KeynoteText = KeynoteNote.Text
+        AddHandler KeynoteNote.TextChanged, AddressOf KeynoteNote_TextChanged
+    End Sub
+
+    Private Sub DetailNote_TextChanged(sender As Object, e As TextChangedEventArgs)
+        RemoveHandler DetailNote.TextChanged, AddressOf DetailNote_TextChanged
+        Dim selStart As Integer = DetailNote.SelectionStart
+        Dim selLen As Integer = DetailNote.SelectionLength
+        DetailNote.Text = CStr(SharedCode.formatCaseString(DetailNote.Text))
+        DetailNote.SelectionStart = selStart
+        DetailNote.SelectionLength = selLen
+        DetailNote.ToolTip = DetailNote.Text
+        _KeynoteData.KeynoteText2 = DetailNote.Text
+        AddHandler DetailNote.TextChanged, AddressOf DetailNote_TextChanged
+    End Sub
+#End Region
+
+#Region " keynote number handlers "
+    Private Function IsAlphaNumeric(text As String) As Boolean
+        For Each c As Char In text
+            If Not Char.IsLetterOrDigit(c) Then
+                Return False
+            End If
+        Next
+        Return True
+    End Function
+
+    Private Sub KeynoteNo_TextChanged(sender As Object, e As TextChangedEventArgs)
+        RemoveHandler txtKeynoteNo.TextChanged, AddressOf KeynoteNo_TextChanged
+        If Not IsAlphaNumeric(txtKeynoteNo.Text) Then
+            lblError.Content = "Keynote number must"
+            lblError2.Content = "be alphanumeric"
+            lblError.Visibility = Visibility.Visible
+            lblError2.Visibility = Visibility.Visible
+            btnOK.IsEnabled = False
+            AddHandler txtKeynoteNo.TextChanged, AddressOf KeynoteNo_TextChanged
+            Exit Sub
+        End If
+        If txtKeynoteNo.Text.ToLower <> LCase(_passedinNumber) Then
+            For Each sKnNo As String In _KeynoteData.pKeynoteNumbers
+                If sKnNo.ToLower = txtKeynoteNo.Text.ToLower Then
+                    lblError.Content = "Error:"
+                    lblError2.Content = "Number already in use."
+                    lblError.Visibility = Visibility.Visible
+                    lblError2.Visibility = Visibility.Visible
+                    btnOK.IsEnabled = False
+                    AddHandler txtKeynoteNo.TextChanged, AddressOf KeynoteNo_TextChanged
+                    Exit Sub
+                End If
+            Next
+        End If
+        lblError.Visibility = Visibility.Hidden
+        lblError2.Visibility = Visibility.Hidden
+        Dim TBselStart As Integer = txtKeynoteNo.SelectionStart
+        Dim TBselLen As Integer = txtKeynoteNo.SelectionLength
+        txtKeynoteNo.Text = CStr(SharedCode.formatCaseString(txtKeynoteNo.Text))
+        txtKeynoteNo.SelectionStart = TBselStart
+        txtKeynoteNo.SelectionLength = TBselLen
+        If KeynoteNote.Text <> "" Then btnOK.IsEnabled = True
+        _KeynoteData.KeynoteNumber = txtKeynoteNo.Text
+        AddHandler txtKeynoteNo.TextChanged, AddressOf KeynoteNo_TextChanged
+    End Sub
+#End Region
+
+    Private Sub Window_Closing(sender As Object, e As CancelEventArgs)
+        If _okBtnClicked = False Then
+            _KeynoteData = Nothing
+        End If
+    End Sub
+End Class

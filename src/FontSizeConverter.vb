@@ -1,0 +1,37 @@
+Imports System.Globalization
+Imports System.Windows.Data
+
+''' <summary>
+''' Gives a larger font to codes 0 and 1.
+''' </summary>
+Public Class FontSizeConverter
+    Implements IValueConverter
+
+    ''' <summary>
+    ''' Codes 0 and 1 return 16 and every other code returns 14. Nothing converts to 0, so it also
+    ''' gets 16. The result is a boxed Integer.
+    ''' </summary>
+    Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
+        ' Ensure the value is an integer
+        Dim boolValue As Integer = CType(value, Integer)
+
+        ' Convert boolValues to Integers
+        ' 0 = Master Lib (Text = Black, Excel = Blue)
+        ' 1 = Project Lib (Text = Black, Excel = Blue)
+        ' 2 = Current Project (Text = Black, Excel = Black)
+        ' 3 = Revit Detail Note (Text = Blue, Excel = Blue)
+
+
+        ' Return type based on boolean value
+        If boolValue = 0 Or boolValue = 1 Then
+            Return 16
+        Else : Return 14
+        End If
+
+    End Function
+
+    Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
+        ' ConvertBack is not needed for one-way binding; throw a NotImplementedException if called
+        Throw New NotImplementedException()
+    End Function
+End Class

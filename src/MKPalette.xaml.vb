@@ -1,0 +1,399 @@
+Imports System.Windows
+Imports Autodesk.Revit.UI
+Imports Autodesk.Revit.DB.Events
+Imports Syncfusion.UI.Xaml.TreeView
+Imports Syncfusion.UI.Xaml.TreeView.Engine
+Imports Syncfusion.UI.Xaml.TreeView.Helpers
+Imports DevExpress.Xpf.Core
+Imports Newtonsoft.Json
+Imports Microsoft.AspNetCore.SignalR.Client
+Imports System.Windows.Media
+
+Partial Public Class MKPalette
+    Inherits System.Windows.Controls.UserControl
+    Implements IDockablePaneProvider
+
+
+    Dim signalRCon As HubConnection
+    Private _rmcNode As TreeViewNode
+    Dim _webBrowserInitialized As Boolean = False
+    Dim _webBrowserMasterBIMInitialized As Boolean = False
+    Dim tokenList As New List(Of String)
+    Dim tokenListSpecLst As New List(Of String)
+    Dim NodeIsBeingDrgged As Boolean = False
+
+    Friend WithEvents mainGrid As System.Windows.Controls.Grid
+    Friend WithEvents Lbl_Top As System.Windows.Controls.Label
+    Friend WithEvents TopMenuBar As DevExpress.Xpf.Bars.MainMenuControl
+    Friend WithEvents Btn_Refresh As DevExpress.Xpf.Bars.BarButtonItem
+    Friend WithEvents Btn_Link As DevExpress.Xpf.Bars.BarButtonItem
+    Friend WithEvents Btn_Link2 As DevExpress.Xpf.Bars.BarSplitButtonItem
+    Friend WithEvents Btn_Audit As DevExpress.Xpf.Bars.BarButtonItem
+    Friend WithEvents Btn_Snapshot As DevExpress.Xpf.Bars.BarButtonItem
+    Friend WithEvents Btn_ExportSplit As DevExpress.Xpf.Bars.BarSplitButtonItem
+    Friend WithEvents Btn_Settings As DevExpress.Xpf.Bars.BarButtonItem
+    Friend WithEvents mk_Tabs As DevExpress.Xpf.Core.DXTabControl
+    Friend WithEvents treeView As Syncfusion.UI.Xaml.TreeView.SfTreeView
+    Friend WithEvents mi_ReloadSpecs As System.Windows.Controls.MenuItem
+    Friend WithEvents treeView_SpecDetail As Syncfusion.UI.Xaml.TreeView.SfTreeView
+    Friend WithEvents mi_Edit As System.Windows.Controls.MenuItem
+    Friend WithEvents mi_Delete As System.Windows.Controls.MenuItem
+    Friend WithEvents mi_Reinstate As System.Windows.Controls.MenuItem
+    Friend WithEvents treeViewNZBC As Syncfusion.UI.Xaml.TreeView.SfTreeView
+    Friend WithEvents webview1 As Microsoft.Web.WebView2.Wpf.WebView2
+    Friend WithEvents webview2 As Microsoft.Web.WebView2.Wpf.WebView2
+    Friend WithEvents devExpress_Tokin As DevExpress.Xpf.Editors.ComboBoxEdit
+    Friend WithEvents tokenEditorBehavior As DevExpress.Xpf.Editors.TokenEditorBehavior
+    Friend WithEvents devExpress_Tokin2 As DevExpress.Xpf.Editors.ComboBoxEdit
+    Friend WithEvents tokenEditorBehavior2 As DevExpress.Xpf.Editors.TokenEditorBehavior
+    Friend WithEvents txtBox_StatusBar As DevExpress.Xpf.Editors.TextEdit
+    Friend WithEvents pBar As DevExpress.Xpf.Editors.ProgressBarEdit
+
+    Sub SetupDockablePane(data As DockablePaneProviderData) Implements IDockablePaneProvider.SetupDockablePane
+        data.FrameworkElement = Me
+
+        ' Create your state object.
+
+#If ReVit2026 Then
+        Dim state As New DockablePaneState
+
+        ' Define your DockPosition.
+        ' State is inactive by default, but you can activate it by setting state.Show to true.
+        state.DockPosition = DockPosition.Floating
+
+        state.MinimumHeight = 800
+        state.MinimumWidth = 400
+        state.TabBehind = Autodesk.Revit.UI.DockablePanes.BuiltInDockablePanes.ProjectBrowser
+
+        ' Finally, set the initial state of your pane.
+#End If
+        data.InitialState = state
+
+        data.VisibleByDefault = True
+
+
+    End Sub
+
+
+    Sub New()
+
+
+        InitializeComponent()
+
+        Try
+
+            Try
+                SharedCode.ExtEventHandler_ChangeSpec = New ExtEvent_ChangeSpec
+                SharedCode.extEventChangeSpec = ExternalEvent.Create(SharedCode.ExtEventHandler_ChangeSpec)
+            Catch ex As Exception
+                MsgBox(ex.Message & vbNewLine & ex.StackTrace)
+            End Try
+            Try
+                SharedCode.ExtEventHandler_ReloadSpec = New ExtEvent_ReloadSpec
+                SharedCode.extEventReloadSpec = ExternalEvent.Create(SharedCode.ExtEventHandler_ReloadSpec)
+            Catch ex As Exception
+                MsgBox(ex.Message & vbNewLine & ex.StackTrace)
+            End Try
+
+            Try
+                SharedCode.ExtEventHandler_Audit = New ExtEvent_Audit
+                SharedCode.extEventAudit = ExternalEvent.Create(SharedCode.ExtEventHandler_Audit)
+            Catch ex As Exception
+                MsgBox(ex.Message & vbNewLine & ex.StackTrace)
+            End Try
+
+
+            AddHandler SharedCode.SharedUIApplication.ViewActivated, AddressOf Application_ViewActivated
+            AddHandler SharedCode.SharedUIApplication.Application.DocumentOpened, AddressOf Application_DocumentOpened
+            AddHandler SharedCode.SharedUIApplication.Application.DocumentClosing, AddressOf Application_DocumentClosing
+            AddHandler SharedCode.SharedUIApplication.Idling, AddressOf revitidol
+
+
+            Dim myData As Object = FindResource("MyViewModelInstance")
+
+            If myData IsNot Nothing Then
+                Dim viewModel As VM_Main = TryCast(myData, VM_Main)
+                If viewModel IsNot Nothing Then
+                    ' Access the properties of the ViewModel
+                    If UIThemeManager.CurrentTheme = 1 Then
+                        viewModel.RevitDarkMode = False
+                    Else
+                        viewModel.RevitDarkMode = True
+                    End If
+                End If
+            End If
+
+
+            Try
+
+                Dim theme = DevExpress.Xpf.Core.Theme.FindTheme("MK3Dark")
+                If theme Is Nothing Then
+                    ' Create custom theme
+                    SharedCode.darkTheme = New DevExpress.Xpf.Core.Theme("MK3Dark", "DevExpress.Xpf.Themes.MK3Dark.v23.2", "Standard Themes")
+                    SharedCode.darkTheme.AssemblyName = "DevExpress.Xpf.Themes.MK3Dark.v23.2"
+                    DevExpress.Xpf.Core.Theme.RegisterTheme(SharedCode.darkTheme)
+                Else
+                    ' Use existing theme
+                End If
+
+                AddHandler SharedCode.SharedUIApplication.ThemeChanged, AddressOf themeChanged
+            Catch ex As Exception
+                SharedCode.Logger("Dark Theme failed on startup.  Please contact Priravia Support for further help!")
+                SharedCode.Logger(ex.Message & vbNewLine & ex.StackTrace)
+                SharedCode.darkThemeFailed = True
+            End Try
+
+
+            mk_Tabs.Margin = New Thickness(10, 32, 10, 42)
+
+            LogUserIn()
+
+            If SharedCode.darkThemeFailed = False Then
+                themeChanged(Nothing, Nothing)
+            End If
+
+        Catch ex As Exception
+            MsgBox(ex.Message & vbNewLine & ex.StackTrace)
+        End Try
+
+    End Sub
+
+
+
+    Private Sub themeChanged(sender As Object, e As Autodesk.Revit.UI.Events.ThemeChangedEventArgs)
+
+        If SharedCode.darkThemeFailed = False Then
+            Try
+
+                Dim t = UIThemeManager.CurrentTheme
+
+                If UIThemeManager.CurrentTheme = 1 Then
+
+                    SharedCode.SharedVM.RevitDarkMode = False
+
+
+                    DevExpress.Xpf.Core.ThemeManager.SetThemeName(Me, "Office2016White")
+                    mainGrid.Background = New SolidColorBrush(Colors.White)
+
+
+                    Lbl_Top.Foreground = New SolidColorBrush(Colors.Black)
+
+
+                    Try
+                        DevExpress.Xpf.Core.ThemeManager.SetThemeName(TopMenuBar, "Office2016White")
+                    Catch ex As Exception
+
+                    End Try
+                    Try
+                        DevExpress.Xpf.Core.ThemeManager.SetThemeName(devExpress_Tokin, "Office2016White")
+                    Catch ex As Exception
+
+                    End Try
+                    Try
+                        DevExpress.Xpf.Core.ThemeManager.SetThemeName(devExpress_Tokin2, "Office2016White")
+                    Catch ex As Exception
+
+                    End Try
+
+                    DevExpress.Xpf.Core.ThemeManager.SetThemeName(txtBox_StatusBar, "Office2016White")
+                    Try
+                        DevExpress.Xpf.Core.ThemeManager.SetThemeName(txtBox_StatusBar, "Office2016White")
+                    Catch ex As Exception
+
+                    End Try
+                    For Each item As DXTabItem In mk_Tabs.Items
+                        SharedCode.setTabTextColor(item, item.IsSelected)
+                    Next
+
+                Else
+                    SharedCode.SharedVM.RevitDarkMode = True
+
+                    Dim myColor As String
+
+                    myColor = "#3B4453"
+
+
+                    Dim newColor As Color
+                    newColor = CType(ColorConverter.ConvertFromString(myColor), Color)
+
+                    Dim scb As New SolidColorBrush(newColor)
+
+                    mainGrid.Background = scb
+
+
+                    DevExpress.Xpf.Core.ThemeManager.SetThemeName(Me, "MK3Dark")
+
+                    myColor = "#8294B2"
+
+                    newColor = CType(ColorConverter.ConvertFromString(myColor), Color)
+
+                    Lbl_Top.Foreground = New SolidColorBrush(newColor)
+
+                    Try
+                        DevExpress.Xpf.Core.ThemeManager.SetThemeName(TopMenuBar, "MK3Dark")
+                    Catch ex As Exception
+
+                    End Try
+                    Try
+                        DevExpress.Xpf.Core.ThemeManager.SetThemeName(devExpress_Tokin, "MK3Dark")
+                    Catch ex As Exception
+
+                    End Try
+
+                    Try
+                        DevExpress.Xpf.Core.ThemeManager.SetThemeName(devExpress_Tokin2, "MK3Dark")
+                    Catch ex As Exception
+
+                    End Try
+
+
+                    DevExpress.Xpf.Core.ThemeManager.SetThemeName(txtBox_StatusBar, "MK3Dark")
+                    Try
+                        DevExpress.Xpf.Core.ThemeManager.SetThemeName(txtBox_StatusBar, "MK3Dark")
+                    Catch ex As Exception
+
+                    End Try
+
+                End If
+                For Each item As DXTabItem In mk_Tabs.Items
+                    SharedCode.setTabTextColor(item, item.IsSelected)
+                Next
+
+            Catch ex As Exception
+                SharedCode.Logger(ex.Message.ToString & vbCrLf & ex.StackTrace.ToString)
+                DevExpress.Xpf.Core.ThemeManager.SetThemeName(Me, "Office2016White")
+                mainGrid.Background = New SolidColorBrush(Colors.White)
+
+                DevExpress.Xpf.Core.ThemeManager.SetThemeName(txtBox_StatusBar, "Office2016White")
+            End Try
+        End If
+
+    End Sub
+
+
+    Private Sub revitidol(sender As Object, ByVal e As Autodesk.Revit.UI.Events.IdlingEventArgs)
+
+        If SharedCode.ProcessedIdle Then
+            Try
+                SharedCode.isKeynoteBeingDropped = False
+                SharedCode.ProcessedIdle = False
+
+                SharedCode.Logger("=======================================revit Is now Idle===========================================")
+
+            Catch ex As Exception
+
+            End Try
+
+        End If
+
+
+    End Sub
+
+
+    Private Sub Application_DocumentClosing(sender As Object, ByVal e As DocumentClosingEventArgs)
+        Try
+            If SharedCode.SharedVM.LoggedIn Then
+                Dim jsonUtils As New MKJsonUtils
+                jsonUtils.ExportSnapFile(SharedCode.SharedVM.SelectedSpecGUID)
+                SharedCode.SharedVM.SelectedSpecGUID = ""
+                SharedCode.SpecGUIDHasChanged = True
+                SharedCode.SharedVM.SelectedTabIndex = 1
+            End If
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    Private Sub LogUserIn()
+
+        If Not System.IO.Directory.Exists(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\" & "Masterkey") Then
+            System.IO.Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\" & "Masterkey")
+        End If
+        If System.IO.File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\" & "Masterkey\activationR3.txt") Then
+            Try
+
+                Dim theText = IO.File.ReadAllText(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\" & "Masterkey\activationR3.txt")
+                Dim splitUp() As String = Split(theText, "|##|")
+                Dim encryptDecrypt As New EncryptStr("MasterKey")
+                Dim userLoguin As New UsersLoginInfo With {.username = encryptDecrypt.DecryptData(splitUp(1)), .password = encryptDecrypt.DecryptData(splitUp(2)), .sessionKey = encryptDecrypt.DecryptData(splitUp(3))}
+
+
+                If userLoguin.sessionKey <> "" Then
+                    Using client = New System.Net.Http.HttpClient
+                        client.DefaultRequestHeaders.Add("sessionKey", userLoguin.sessionKey)
+                        Dim apiResponse = client.GetAsync(SharedCode.mkAPIAddress & "/mk3/mk-version/get-current-mk-version-message" & "?versionKey=" & "YOUR_VERSION_KEY").Result
+
+                        If apiResponse.StatusCode = Net.HttpStatusCode.OK Then
+                            Dim restResults = apiResponse.Content.ReadAsStringAsync.Result
+                            Dim versionResults As NS_MKVersion.MK_Version = JsonConvert.DeserializeObject(Of NS_MKVersion.MK_Version)(restResults)
+                            If versionResults.state = "1" Then
+
+                                Dim myData As Object = FindResource("MyViewModelInstance")
+                                If myData IsNot Nothing Then
+                                    Dim viewModel As VM_Main = TryCast(myData, VM_Main)
+                                    If viewModel IsNot Nothing Then
+                                        SharedCode.SharedVM = viewModel
+                                        viewModel.Mk_Credentials.SessionToken = userLoguin.sessionKey
+                                        viewModel.Mk_Credentials.UserEmail = userLoguin.username
+                                        viewModel.Mk_Credentials.UserPassword = userLoguin.password
+                                        viewModel.LoggedIn = True
+                                        viewModel.SelectedTabIndex = 1
+                                        connect2SignalRHub(userLoguin.sessionKey)
+                                        SharedCode.LoggedInDomainEmail = userLoguin.username
+                                    End If
+                                End If
+                            Else
+
+                                Dim myData As Object = FindResource("MyViewModelInstance")
+                                If myData IsNot Nothing Then
+                                    Dim viewModel As VM_Main = TryCast(myData, VM_Main)
+                                    If viewModel IsNot Nothing Then
+                                        viewModel.LoggedIn = False
+                                        viewModel.Mk_Credentials.Message = "Please enter your MasterKey credentials to login."
+                                        viewModel.SelectedTabIndex = 0
+                                        SharedCode.SharedVM = viewModel
+                                    End If
+                                End If
+                            End If
+                        End If
+                    End Using
+                Else
+
+                    Dim myData As Object = FindResource("MyViewModelInstance")
+                    If myData IsNot Nothing Then
+                        Dim viewModel As VM_Main = TryCast(myData, VM_Main)
+                        If viewModel IsNot Nothing Then
+                            viewModel.LoggedIn = False
+                            viewModel.Mk_Credentials.Message = "Please enter your MasterKey credentials to login."
+                            viewModel.SelectedTabIndex = 0
+                            SharedCode.SharedVM = viewModel
+                        End If
+                    End If
+                End If
+            Catch ex As Exception
+                MsgBox(ex.Message)
+            End Try
+        Else
+
+            Dim myData As Object = FindResource("MyViewModelInstance")
+            If myData IsNot Nothing Then
+                Dim viewModel As VM_Main = TryCast(myData, VM_Main)
+                If viewModel IsNot Nothing Then
+                    viewModel.LoggedIn = False
+                    viewModel.Mk_Credentials.Message = "Please enter your MasterKey credentials to login."
+                    viewModel.SelectedTabIndex = 0
+                    SharedCode.SharedVM = viewModel
+                End If
+            End If
+        End If
+
+
+    End Sub
+
+
+    Private Function HubConnection_Closed(ByVal exception As Exception) As Task
+        System.Windows.Forms.MessageBox.Show(String.Format("Connection closed: {0}", exception.Message))
+        Return Task.CompletedTask
+    End Function
+
+End Class
