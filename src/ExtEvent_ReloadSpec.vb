@@ -102,7 +102,7 @@ Public Class ExtEvent_ReloadSpec
 
         Dim admin = New FilteredElementCollector(doc)
         Dim extractorFilter = New LogicalOrFilter(New ElementIsElementTypeFilter(), New ElementCategoryFilter(BuiltInCategory.OST_Materials))
-        Dim elements As New FilteredElementCollector(SharedUIApplication.ActiveUIDocument.Document)
+        Dim elements As New FilteredElementCollector(doc)
         elements.WherePasses(extractorFilter)
         Try
             ' If the union throws, the result still holds the types and materials.

@@ -15,7 +15,7 @@ Friend NotInheritable Class KeynotesDatabase
         End Get
     End Property
     Public Shared Function IsValidDBKey(ByVal key As String) As Boolean
-        Return key
+        Return Not String.IsNullOrEmpty(key)
     End Function
     ''' <summary>
     ''' Adds every kn_NextGenDoc entry that is neither DuplicateWS nor deleted. A failing entry

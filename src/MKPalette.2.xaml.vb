@@ -7,9 +7,6 @@ Imports Syncfusion.UI.Xaml.TreeView
 Partial Public Class MKPalette
     Inherits System.Windows.Controls.UserControl
 
-    Private tokenList As List(Of String)
-
-    Private tokenListSpecLst As List(Of String)
 
     'SpecSummary methods
     Private Sub populateCompanySpecTree(ByVal myViewModel As VM_Main)
@@ -217,6 +214,21 @@ Partial Public Class MKPalette
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' Linking a specification writes the project information. Without worksharing anyone may;
+    ''' when another user has ProjectInformation checked out, this user may not.
+    ''' </summary>
+    Private Function doYouHavePermissiontoEditPInfo() As Boolean
+        Dim doc As Document = SharedUIApplication.ActiveUIDocument.Document
+        If Not doc.IsWorkshared Then Return True
+        Dim OwnerName As String = ""
+        If WorksharingUtils.GetCheckoutStatus(doc, doc.ProjectInformation.Id, OwnerName) = CheckoutStatus.OwnedByOtherUser Then
+            System.Windows.Forms.MessageBox.Show("The Project Information is currently checked out by " & OwnerName & ". Please try again later.", "Project Information Checked Out", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
+            Return False
+        End If
+        Return True
+    End Function
 
     ''' <summary>
     ''' Clearing the editor drops all tokens and restores the full detail tree. The next token then

@@ -52,7 +52,6 @@ Partial Public Class MKPalette
     Inherits System.Windows.Controls.UserControl
 
 
-    Dim _rmcNode As TreeViewNode
     ''' <summary>
     ''' Rebuilds the summary tree from the unfiltered snapshot whenever the tokens change.
     ''' </summary>

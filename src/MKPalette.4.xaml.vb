@@ -44,69 +44,7 @@ Partial Public Class MKPalette
                     Dim vm As VM_Main
                     vm = TryCast(vm1, VM_Main)
                     If vm IsNot Nothing Then
-
-                        vm.PBarVisibility = Visibility.Visible
-                        vm.Status = "Getting Company Specifications"
-                        vm.SpecSearch = True
-                        vm.SpecDetailSearch = False
-                        SharedVM.StatusBarViz = Visibility.Visible
-
-                        ' The summary is fetched only while none is cached. Later visits reuse it
-                        ' and only rebuild the label from the first "Internal" specification.
-                        If vm.Mk_SpecSummary Is Nothing Then
-
-                            Using client As HttpClient = New HttpClient
-                                client.DefaultRequestHeaders.Add("sessionKey", vm.Mk_Credentials.SessionToken)
-                                Dim SpecSummary As NS_SpecSummary.SpecSummary = Nothing
-                                ' Any request or JSON failure is swallowed and leaves SpecSummary
-                                ' as Nothing, which starts the retry loop below.
-                                Try
-                                    SpecSummary = Await client.GetFromJsonAsync(Of NS_SpecSummary.SpecSummary)(mkAPIAddress & "/mk3/specs-summary?versionKey=" & vm.Mk_Credentials.VersionKey)
-                                Catch EX As Exception
-                                End Try
-
-                                If SpecSummary Is Nothing Then
-                                    Dim RetryCount = 0
-                                    ' Up to five more attempts, one second apart, so at most six
-                                    ' requests in all. Each attempt uses a new client carrying the
-                                    ' same session header.
-                                    While SpecSummary Is Nothing AndAlso RetryCount < 5
-                                        Await Task.Delay(1000)
-                                        Using retryClient As HttpClient = New HttpClient
-                                            retryClient.DefaultRequestHeaders.Add("sessionKey", vm.Mk_Credentials.SessionToken)
-                                            Try
-                                                SpecSummary = Await retryClient.GetFromJsonAsync(Of NS_SpecSummary.SpecSummary)(mkAPIAddress & "/mk3/specs-summary?versionKey=" & vm.Mk_Credentials.VersionKey)
-                                            Catch EX As Exception
-                                            End Try
-                                        End Using
-                                        RetryCount += 1
-                                    End While
-                                End If
-
-                                ' Only a state of "1" caches the summary and builds the tree. Any
-                                ' other state logs out and sends the user back to tab 0 with the
-                                ' server's title and description.
-                                If SpecSummary.state = "1" Then
-                                    vm.Mk_SpecSummary = SpecSummary
-                                    ' The keynote display settings come from the summary, so they
-                                    ' are refreshed only when it is fetched.
-                                    vm.Mk_Credentials.KeynoteDisplayPrefID = SpecSummary.data.keynoteDisplayPrefID
-                                    vm.Mk_Credentials.KeynoteDisplayExceptions = SpecSummary.data.keynoteDisplayExceptions
-
-                                    populateCompanySpecTree(vm)
-                                Else
-                                    vm.LoggedIn = False
-                                    vm.Mk_Credentials.Message = SpecSummary.message.title & vbCrLf & vbCrLf & SpecSummary.message.desc
-                                    vm.SelectedTabIndex = 0
-                                End If
-                            End Using
-                        Else
-                            Dim companyName = vm.Mk_SpecSummary.data.specData.ToList.Where(Function(x) x.spectype = "Internal").FirstOrDefault.practiceName
-                            vm.TopLabel = companyName & " - Specifications"
-                        End If
-
-                        vm.Status = "Double click Specification to select."
-                        vm.PBarVisibility = Visibility.Hidden
+                        Await loadSpecList(vm)
                     End If
                 End If
             ElseIf e.NewSelectedIndex = 2 Then
@@ -266,6 +204,89 @@ Partial Public Class MKPalette
             MsgBox(ex.Message & ex.StackTrace)
         End Try
 
+    End Sub
+
+    ''' <summary>
+    ''' Tab 1: builds the specification list, fetching the summary only while none is held.
+    ''' </summary>
+    Private Async Function loadSpecList(vm As VM_Main) As Task
+        vm.PBarVisibility = Visibility.Visible
+        vm.Status = "Getting Company Specifications"
+        vm.SpecSearch = True
+        vm.SpecDetailSearch = False
+        SharedVM.StatusBarViz = Visibility.Visible
+
+        ' The summary is fetched only while none is cached. Later visits reuse it
+        ' and only rebuild the label from the first "Internal" specification.
+        If vm.Mk_SpecSummary Is Nothing Then
+
+            Using client As HttpClient = New HttpClient
+                client.DefaultRequestHeaders.Add("sessionKey", vm.Mk_Credentials.SessionToken)
+                Dim SpecSummary As NS_SpecSummary.SpecSummary = Nothing
+                ' Any request or JSON failure is swallowed and leaves SpecSummary
+                ' as Nothing, which starts the retry loop below.
+                Try
+                    SpecSummary = Await client.GetFromJsonAsync(Of NS_SpecSummary.SpecSummary)(mkAPIAddress & "/mk3/specs-summary?versionKey=" & vm.Mk_Credentials.VersionKey)
+                Catch EX As Exception
+                End Try
+
+                If SpecSummary Is Nothing Then
+                    Dim RetryCount = 0
+                    ' Up to five more attempts, one second apart, so at most six
+                    ' requests in all. Each attempt uses a new client carrying the
+                    ' same session header.
+                    While SpecSummary Is Nothing AndAlso RetryCount < 5
+                        Await Task.Delay(1000)
+                        Using retryClient As HttpClient = New HttpClient
+                            retryClient.DefaultRequestHeaders.Add("sessionKey", vm.Mk_Credentials.SessionToken)
+                            Try
+                                SpecSummary = Await retryClient.GetFromJsonAsync(Of NS_SpecSummary.SpecSummary)(mkAPIAddress & "/mk3/specs-summary?versionKey=" & vm.Mk_Credentials.VersionKey)
+                            Catch EX As Exception
+                            End Try
+                        End Using
+                        RetryCount += 1
+                    End While
+                End If
+
+                ' Only a state of "1" caches the summary and builds the tree. Any
+                ' other state logs out and sends the user back to tab 0 with the
+                ' server's title and description.
+                If SpecSummary.state = "1" Then
+                    vm.Mk_SpecSummary = SpecSummary
+                    ' The keynote display settings come from the summary, so they
+                    ' are refreshed only when it is fetched.
+                    vm.Mk_Credentials.KeynoteDisplayPrefID = SpecSummary.data.keynoteDisplayPrefID
+                    vm.Mk_Credentials.KeynoteDisplayExceptions = SpecSummary.data.keynoteDisplayExceptions
+
+                    populateCompanySpecTree(vm)
+                Else
+                    vm.LoggedIn = False
+                    vm.Mk_Credentials.Message = SpecSummary.message.title & vbCrLf & vbCrLf & SpecSummary.message.desc
+                    vm.SelectedTabIndex = 0
+                End If
+            End Using
+        Else
+            Dim companyName = vm.Mk_SpecSummary.data.specData.ToList.Where(Function(x) x.spectype = "Internal").FirstOrDefault.practiceName
+            vm.TopLabel = companyName & " - Specifications"
+        End If
+
+        vm.Status = "Double click Specification to select."
+        vm.PBarVisibility = Visibility.Hidden
+    End Function
+
+    ''' <summary>
+    ''' Drops the held summary, and the filter's copy of the old list, so the list is fetched again.
+    ''' </summary>
+    Private Async Sub mi_ReloadSpecs_Click(sender As Object, e As RoutedEventArgs)
+        Try
+            Dim vm As VM_Main = TryCast(FindResource("MyViewModelInstance"), VM_Main)
+            If vm Is Nothing Then Exit Sub
+            vm.Mk_SpecSummary = Nothing
+            vm.MkNodeInfo_SpecSummaryUnFiltered = Nothing
+            Await loadSpecList(vm)
+        Catch ex As Exception
+            MsgBox(ex.Message & ex.StackTrace)
+        End Try
     End Sub
 
 End Class

@@ -69,79 +69,110 @@ Partial Public Class MKPalette
                     myKE.ExportSnapFile(SharedVM.SelectedSpecGUID)
 
 
-                    ' Nothing means the document has no committed specification, and tab 1 is
-                    ' shown.
-                    Dim res As Cl_SelectedProject = readPGUIDData(args.Document)
-
-
-                    If res IsNot Nothing Then
-                        'True indicates that the doc has a valid committed specification
-
-                        myVM_VM.SelectedProjectInfo = res
-
-                        myVM_VM.SelectedSpecGUID = res.ProjectGUID
-
-                        ' The cache is keyed by project GUID plus ".json". No cache entry means
-                        ' data must come from the server.
-                        Dim mydjson As String = readFromCache(res.ProjectGUID & ".json")
-                        If mydjson IsNot Nothing Then
-
-                            Dim fullResponse = JsonConvert.DeserializeObject(Of NS_SpecData.SpecDataRoot)(mydjson)
-
-                            'First check version against loaded cached data
-                            Using _client As New HttpClient()
-                                _client.DefaultRequestHeaders.Add("sessionKey", SharedVM.Mk_Credentials.SessionToken)
-                                Dim jsonn As NS_SpecLastUpdated.SpecLastUpdated = Await _client.GetFromJsonAsync(Of NS_SpecLastUpdated.SpecLastUpdated)(
-                                                mkAPIAddress & "/mk3/specs-last-updated/" & res.ProjectGUID & "?versionKey=YOUR_VERSION_KEY", Nothing
-                                                )
-
-                                ' The dates are compared as strings, so any difference discards
-                                ' the cache, whether the server copy is newer or older.
-                                ' SpecGUIDHasChanged is set in every branch; only UseCache depends
-                                ' on the check.
-                                If jsonn.data.dateUpdated.ToString <> fullResponse.data.specData.specification.dateUpdated.ToString Then
-                                    myVM_VM.UseCache = False
-                                    SpecGUIDHasChanged = True
-                                Else
-                                    myVM_VM.UseCache = True
-                                    SpecGUIDHasChanged = True
-                                End If
-                            End Using
-                        Else
-
-                            myVM_VM.UseCache = False
-                            SpecGUIDHasChanged = True
-                        End If
-
-                        myVM_VM.IsNotFamilyDoc = True
-                        myVM_VM.PBarVisibility = Visibility.Visible
-
-
-                        myVM_VM.Status = "Getting selected specification data"
-
-                        myVM_VM.TopLabel = res.ProjectName
-
-                        ' When tab 2 is already selected, the detail source is regenerated here
-                        ' directly. Otherwise only the tab index changes.
-                        If myVM_VM.SelectedTabIndex = 2 Then
-                            Await myVM_VM.GenerateSpecDetailSource()
-                        Else
-                            myVM_VM.SelectedTabIndex = 2
-                        End If
-
-                        ' When the tab was switched instead of regenerated, the bar is hidden
-                        ' again straight away.
-                        myVM_VM.PBarVisibility = Visibility.Hidden
-                    Else
-                        myVM_VM.IsNotFamilyDoc = True
-                        myVM_VM.SelectedTabIndex = 1
-                    End If
+                    Await showDocumentSpec(myVM_VM, args.Document)
                 End If
             End If
         Catch ex As Exception
 
         End Try
 
+    End Sub
+
+    ''' <summary>
+    ''' Shows the document's committed specification on tab 2, or the specification list on tab 1
+    ''' when it has none. Used for a document switch and for a newly opened document.
+    ''' </summary>
+    Private Async Function showDocumentSpec(myVM_VM As VM_Main, doc As Document) As Task
+        ' Nothing means the document has no committed specification, and tab 1 is
+        ' shown.
+        Dim res As Cl_SelectedProject = readPGUIDData(doc)
+
+
+        If res IsNot Nothing Then
+            'True indicates that the doc has a valid committed specification
+
+            myVM_VM.SelectedProjectInfo = res
+
+            myVM_VM.SelectedSpecGUID = res.ProjectGUID
+
+            ' The cache is keyed by project GUID plus ".json". No cache entry means
+            ' data must come from the server.
+            Dim mydjson As String = readFromCache(res.ProjectGUID & ".json")
+            If mydjson IsNot Nothing Then
+
+                Dim fullResponse = JsonConvert.DeserializeObject(Of NS_SpecData.SpecDataRoot)(mydjson)
+
+                'First check version against loaded cached data
+                Using _client As New HttpClient()
+                    _client.DefaultRequestHeaders.Add("sessionKey", SharedVM.Mk_Credentials.SessionToken)
+                    Dim jsonn As NS_SpecLastUpdated.SpecLastUpdated = Await _client.GetFromJsonAsync(Of NS_SpecLastUpdated.SpecLastUpdated)(
+                                    mkAPIAddress & "/mk3/specs-last-updated/" & res.ProjectGUID & "?versionKey=YOUR_VERSION_KEY"
+                                    )
+
+                    ' The dates are compared as strings, so any difference discards
+                    ' the cache, whether the server copy is newer or older.
+                    ' SpecGUIDHasChanged is set in every branch; only UseCache depends
+                    ' on the check.
+                    If jsonn.data.dateUpdated.ToString <> fullResponse.data.specData.specification.dateUpdated.ToString Then
+                        myVM_VM.UseCache = False
+                        SpecGUIDHasChanged = True
+                    Else
+                        myVM_VM.UseCache = True
+                        SpecGUIDHasChanged = True
+                    End If
+                End Using
+            Else
+
+                myVM_VM.UseCache = False
+                SpecGUIDHasChanged = True
+            End If
+
+            myVM_VM.IsNotFamilyDoc = True
+            myVM_VM.PBarVisibility = Visibility.Visible
+
+
+            myVM_VM.Status = "Getting selected specification data"
+
+            myVM_VM.TopLabel = res.ProjectName
+
+            ' When tab 2 is already selected, the detail source is regenerated here
+            ' directly. Otherwise only the tab index changes.
+            If myVM_VM.SelectedTabIndex = 2 Then
+                Await myVM_VM.GenerateSpecDetailSource()
+            Else
+                myVM_VM.SelectedTabIndex = 2
+            End If
+
+            ' When the tab was switched instead of regenerated, the bar is hidden
+            ' again straight away.
+            myVM_VM.PBarVisibility = Visibility.Hidden
+        Else
+            myVM_VM.IsNotFamilyDoc = True
+            myVM_VM.SelectedTabIndex = 1
+        End If
+    End Function
+
+    ''' <summary>
+    ''' A document opened while another project is open is shown by Application_ViewActivated when
+    ''' its view opens. The session's first document (or one opened after all others closed) has no
+    ''' previous view there, so it is shown here. Linked documents are never shown.
+    ''' </summary>
+    Private Async Sub Application_DocumentOpened(sender As Object, e As DocumentOpenedEventArgs)
+        Try
+            Dim myVM_VM As VM_Main = TryCast(Me.FindResource("MyViewModelInstance"), VM_Main)
+            If myVM_VM Is Nothing OrElse Not myVM_VM.LoggedIn OrElse e.Document.IsLinked Then Exit Sub
+            For Each d As Document In e.Document.Application.Documents
+                If d IsNot e.Document AndAlso Not d.IsLinked Then Exit Sub
+            Next
+            If e.Document.IsFamilyDocument Then
+                myVM_VM.IsNotFamilyDoc = False
+                myVM_VM.SelectedTabIndex = 4
+            Else
+                Await showDocumentSpec(myVM_VM, e.Document)
+            End If
+        Catch ex As Exception
+
+        End Try
     End Sub
 
     Private Async Sub Button_Click_Login(sender As Object, e As RoutedEventArgs)
@@ -176,7 +207,7 @@ Partial Public Class MKPalette
             Dim jsonString = response.Content.ReadAsStringAsync().Result
             Dim myData = JsonConvert.DeserializeObject(Of Account_Ret)(jsonString)
             If myData.state = "1" Then
-                ' SharedVM is assigned only after a successful login. The view-activation handler
+                ' SharedVM already holds this view model (set in New). The view-activation handler
                 ' and the cache checks read the session token through it.
                 SharedVM = myVM_VM
                 myVM_VM.Mk_Credentials.SessionToken = myData.data.sessionkey
@@ -191,7 +222,7 @@ Partial Public Class MKPalette
                 'Store Cred on file
                 'activationR3.txt file base 64 string
                 Dim fc As New StreamWriter(Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData) & "\Masterkey\activationR3.txt", False)
-                Dim encOBJ As New EncryptStr("YOUR_ENCRYPTION_KEY")
+                Dim encOBJ As New EncryptStr("MasterKey")
                 ' Writes one line of four encrypted fields separated by "|##|": Windows user name,
                 ' email, password, session key. Readers of the file depend on this order. Passing
                 ' False to the writer replaces any earlier contents.
@@ -209,7 +240,7 @@ Partial Public Class MKPalette
                             Dim mySAPI As NS_SpecSummary.SpecSummary = Nothing
                             Try
                                 mySAPI = Await _client.GetFromJsonAsync(Of NS_SpecSummary.SpecSummary)(
-                                                    mkAPIAddress & "/mk3/specs-summary?versionKey=" & myVM_VM.Mk_Credentials.VersionKey, Nothing
+                                                    mkAPIAddress & "/mk3/specs-summary?versionKey=" & myVM_VM.Mk_Credentials.VersionKey
                                                     )
                             Catch ex As Exception
 
@@ -227,7 +258,7 @@ Partial Public Class MKPalette
                                         _client2.DefaultRequestHeaders.Add("sessionKey", myVM_VM.Mk_Credentials.SessionToken)
                                         Try
                                             mySAPI = Await _client2.GetFromJsonAsync(Of NS_SpecSummary.SpecSummary)(
-                                                        mkAPIAddress & "/mk3/specs-summary?versionKey=" & myVM_VM.Mk_Credentials.VersionKey, Nothing
+                                                        mkAPIAddress & "/mk3/specs-summary?versionKey=" & myVM_VM.Mk_Credentials.VersionKey
                                                         )
                                         Catch ex As Exception
 
@@ -265,7 +296,7 @@ Partial Public Class MKPalette
                             Using _client As New HttpClient()
                                 _client.DefaultRequestHeaders.Add("sessionKey", SharedVM.Mk_Credentials.SessionToken)
                                 Dim jsonn As NS_SpecLastUpdated.SpecLastUpdated = Await _client.GetFromJsonAsync(Of NS_SpecLastUpdated.SpecLastUpdated)(
-                                            mkAPIAddress & "/mk3/specs-last-updated/" & res.ProjectGUID & "?versionKey=YOUR_VERSION_KEY", Nothing
+                                            mkAPIAddress & "/mk3/specs-last-updated/" & res.ProjectGUID & "?versionKey=YOUR_VERSION_KEY"
                                             )
 
                                 If jsonn.data.dateUpdated.ToString <> fullResponse.data.specData.specification.dateUpdated.ToString Then

@@ -22,32 +22,6 @@ Partial Public Class MKPalette
     Dim tokenListSpecLst As New List(Of String)
     Dim NodeIsBeingDrgged As Boolean = False
 
-    Friend WithEvents mainGrid As System.Windows.Controls.Grid
-    Friend WithEvents Lbl_Top As System.Windows.Controls.Label
-    Friend WithEvents TopMenuBar As DevExpress.Xpf.Bars.MainMenuControl
-    Friend WithEvents Btn_Refresh As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents Btn_Link As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents Btn_Link2 As DevExpress.Xpf.Bars.BarSplitButtonItem
-    Friend WithEvents Btn_Audit As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents Btn_Snapshot As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents Btn_ExportSplit As DevExpress.Xpf.Bars.BarSplitButtonItem
-    Friend WithEvents Btn_Settings As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents mk_Tabs As DevExpress.Xpf.Core.DXTabControl
-    Friend WithEvents treeView As Syncfusion.UI.Xaml.TreeView.SfTreeView
-    Friend WithEvents mi_ReloadSpecs As System.Windows.Controls.MenuItem
-    Friend WithEvents treeView_SpecDetail As Syncfusion.UI.Xaml.TreeView.SfTreeView
-    Friend WithEvents mi_Edit As System.Windows.Controls.MenuItem
-    Friend WithEvents mi_Delete As System.Windows.Controls.MenuItem
-    Friend WithEvents mi_Reinstate As System.Windows.Controls.MenuItem
-    Friend WithEvents treeViewNZBC As Syncfusion.UI.Xaml.TreeView.SfTreeView
-    Friend WithEvents webview1 As Microsoft.Web.WebView2.Wpf.WebView2
-    Friend WithEvents webview2 As Microsoft.Web.WebView2.Wpf.WebView2
-    Friend WithEvents devExpress_Tokin As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents tokenEditorBehavior As DevExpress.Xpf.Editors.TokenEditorBehavior
-    Friend WithEvents devExpress_Tokin2 As DevExpress.Xpf.Editors.ComboBoxEdit
-    Friend WithEvents tokenEditorBehavior2 As DevExpress.Xpf.Editors.TokenEditorBehavior
-    Friend WithEvents txtBox_StatusBar As DevExpress.Xpf.Editors.TextEdit
-    Friend WithEvents pBar As DevExpress.Xpf.Editors.ProgressBarEdit
 
     Sub SetupDockablePane(data As DockablePaneProviderData) Implements IDockablePaneProvider.SetupDockablePane
         data.FrameworkElement = Me
@@ -79,6 +53,7 @@ Partial Public Class MKPalette
 
 
         InitializeComponent()
+        SharedCode.SharedVM = FindResource("MyViewModelInstance")
 
         Try
 
@@ -390,6 +365,30 @@ Partial Public Class MKPalette
 
     End Sub
 
+
+    ''' <summary>
+    ''' Listens on the API's hub, signed in with the session key. Every change message is kept on
+    ''' disk; one for the selected specification marks the palette out of sync until a refresh.
+    ''' </summary>
+    Private Async Sub connect2SignalRHub(sessionKey As String)
+        Try
+            signalRCon = New HubConnectionBuilder().WithUrl(SharedCode.mkAPIAddress & "/mk3/hub", Sub(o) o.Headers.Add("sessionKey", sessionKey)).Build()
+            signalRCon.On(Of SignalRMsg)("ReceiveMessage", Sub(msg)
+                                                              Dim jsonUtils As New MKJsonUtils
+                                                              jsonUtils.ExportSignalRMsgFile(msg)
+                                                              Me.Dispatcher.Invoke(Sub()
+                                                                                       If msg.SpecGUID = SharedCode.SharedVM.SelectedSpecGUID Then
+                                                                                           SharedCode.SharedVM.IsUpToDate = False
+                                                                                           SharedCode.SharedVM.Status = "MasterKey and Revit are out of Sync"
+                                                                                       End If
+                                                                                   End Sub)
+                                                          End Sub)
+            AddHandler signalRCon.Closed, AddressOf HubConnection_Closed
+            Await signalRCon.StartAsync()
+        Catch ex As Exception
+            SharedCode.Logger("SignalR connection failed: " & ex.Message)
+        End Try
+    End Sub
 
     Private Function HubConnection_Closed(ByVal exception As Exception) As Task
         System.Windows.Forms.MessageBox.Show(String.Format("Connection closed: {0}", exception.Message))

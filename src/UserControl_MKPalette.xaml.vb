@@ -569,6 +569,13 @@ Partial Public Class MKPalette
         SharedCode.extEventAudit.Raise()
     End Sub
 
+    ''' <summary>
+    ''' Reloads the keynote table from the linked specification in Revit's API context.
+    ''' </summary>
+    Private Sub Btn_Refresh_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs)
+        SharedCode.extEventReloadSpec.Raise()
+    End Sub
+
     Private Sub Btn_ExportSplit_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs)
 
         Dim vm = Me.FindResource("MyViewModelInstance")

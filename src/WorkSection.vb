@@ -1,0 +1,5 @@
+''' <summary>
+''' An item of a multi-selection list (SelectedItemsConverter.ConvertBack).
+''' </summary>
+Public Class WorkSection
+End Class

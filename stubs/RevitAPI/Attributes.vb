@@ -1,0 +1,31 @@
+' Stands in for Revit's API (Autodesk.Revit.Attributes): attributes on external commands.
+Namespace Autodesk.Revit.Attributes
+
+    Public Enum TransactionMode
+        Manual = 1
+        [ReadOnly] = 2
+    End Enum
+
+    Public Enum RegenerationOption
+        Manual = 1
+    End Enum
+
+    <AttributeUsage(AttributeTargets.Class)>
+    Public Class TransactionAttribute
+        Inherits Attribute
+        Public Sub New(mode As TransactionMode)
+            Me.Mode = mode
+        End Sub
+        Public ReadOnly Property Mode As TransactionMode
+    End Class
+
+    <AttributeUsage(AttributeTargets.Class)>
+    Public Class RegenerationAttribute
+        Inherits Attribute
+        Public Sub New(regenerationOption As RegenerationOption)
+            Me.Option = regenerationOption
+        End Sub
+        Public ReadOnly Property [Option] As RegenerationOption
+    End Class
+
+End Namespace

@@ -1,0 +1,168 @@
+' Stands in for Revit's API (Autodesk.Revit.DB.Events): arguments of the application's document events.
+Namespace Autodesk.Revit.DB.Events
+
+    Public Enum RevitAPIEventStatus
+        Failed = -1
+        Succeeded = 0
+        Cancelled = 1
+    End Enum
+
+    Public Class RevitAPIEventArgs
+        Inherits EventArgs
+        Private vCancellable As Boolean
+        Protected vCancelled As Boolean
+        Friend Sub New(cancellable As Boolean)
+            vCancellable = cancellable
+        End Sub
+        Public ReadOnly Property Cancellable As Boolean
+            Get
+                Return vCancellable
+            End Get
+        End Property
+        Public Function IsCancellable() As Boolean
+            Return vCancellable
+        End Function
+        Public Function IsCancelled() As Boolean
+            Return vCancelled
+        End Function
+    End Class
+
+    Public Class RevitAPIPreEventArgs
+        Inherits RevitAPIEventArgs
+        Friend Sub New()
+            MyBase.New(True)
+        End Sub
+        Public Sub Cancel()
+            vCancelled = True
+        End Sub
+    End Class
+
+    Public Class RevitAPIPostEventArgs
+        Inherits RevitAPIEventArgs
+        Private vStatus As RevitAPIEventStatus
+        Friend Sub New(status As RevitAPIEventStatus)
+            MyBase.New(False)
+            vStatus = status
+        End Sub
+        Public ReadOnly Property Status As RevitAPIEventStatus
+            Get
+                Return vStatus
+            End Get
+        End Property
+    End Class
+
+    Public Class ApplicationInitializedEventArgs
+        Inherits RevitAPIEventArgs
+        Friend Sub New()
+            MyBase.New(False)
+        End Sub
+    End Class
+
+    Public Class DocumentOpeningEventArgs
+        Inherits RevitAPIPreEventArgs
+        Private vPathName As String
+        Friend Sub New(pathName As String)
+            vPathName = pathName
+        End Sub
+        Public ReadOnly Property PathName As String
+            Get
+                Return vPathName
+            End Get
+        End Property
+        Public ReadOnly Property DocumentType As DocumentType
+            Get
+                Return If(vPathName.EndsWith(".rfa", StringComparison.OrdinalIgnoreCase), DocumentType.Family, DocumentType.Project)
+            End Get
+        End Property
+    End Class
+
+    Public Class DocumentOpenedEventArgs
+        Inherits RevitAPIPostEventArgs
+        Private vDocument As Document
+        Friend Sub New(document As Document)
+            MyBase.New(RevitAPIEventStatus.Succeeded)
+            vDocument = document
+        End Sub
+        Public ReadOnly Property Document As Document
+            Get
+                Return vDocument
+            End Get
+        End Property
+    End Class
+
+    Public Class DocumentClosingEventArgs
+        Inherits RevitAPIPreEventArgs
+        Private vDocument As Document
+        Friend Sub New(document As Document)
+            vDocument = document
+        End Sub
+        Public ReadOnly Property Document As Document
+            Get
+                Return vDocument
+            End Get
+        End Property
+        Public ReadOnly Property DocumentId As Integer
+            Get
+                Return vDocument.GetHashCode()
+            End Get
+        End Property
+    End Class
+
+    Public Class DocumentSynchronizedWithCentralEventArgs
+        Inherits RevitAPIPostEventArgs
+        Private vDocument As Document
+        Friend Sub New(document As Document)
+            MyBase.New(RevitAPIEventStatus.Succeeded)
+            vDocument = document
+        End Sub
+        Public ReadOnly Property Document As Document
+            Get
+                Return vDocument
+            End Get
+        End Property
+    End Class
+
+    Public Class FamilyLoadedIntoDocumentEventArgs
+        Inherits RevitAPIPostEventArgs
+        Private vDocument As Document
+        Private vFamily As Family
+        Friend Sub New(document As Document, family As Family)
+            MyBase.New(RevitAPIEventStatus.Succeeded)
+            vDocument = document
+            vFamily = family
+        End Sub
+        Public ReadOnly Property Document As Document
+            Get
+                Return vDocument
+            End Get
+        End Property
+        Public ReadOnly Property FamilyName As String
+            Get
+                Return vFamily.Name
+            End Get
+        End Property
+        Public ReadOnly Property FamilyPath As String
+            Get
+                Return ""
+            End Get
+        End Property
+        Public ReadOnly Property NewFamilyId As ElementId
+            Get
+                Return vFamily.Id
+            End Get
+        End Property
+        Public ReadOnly Property OriginalFamilyId As ElementId
+            Get
+                Return ElementId.InvalidElementId
+            End Get
+        End Property
+    End Class
+
+End Namespace
+
+Namespace Autodesk.Revit.DB
+    Public Enum DocumentType
+        Project = 0
+        Family = 1
+    End Enum
+End Namespace

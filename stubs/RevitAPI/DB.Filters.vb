@@ -1,0 +1,135 @@
+' Stands in for Revit's API (Autodesk.Revit.DB): element filters and FilteredElementCollector.
+Namespace Autodesk.Revit.DB
+
+    Public MustInherit Class ElementFilter
+        Public MustOverride Function PassesFilter(element As Element) As Boolean
+        Public Function PassesFilter(document As Document, elementId As ElementId) As Boolean
+            Dim e = document.GetElement(elementId)
+            Return e IsNot Nothing AndAlso PassesFilter(e)
+        End Function
+    End Class
+
+    Public Class ElementIsElementTypeFilter
+        Inherits ElementFilter
+        Private vInverted As Boolean
+        Public Sub New()
+        End Sub
+        Public Sub New(inverted As Boolean)
+            vInverted = inverted
+        End Sub
+        Public Overrides Function PassesFilter(element As Element) As Boolean
+            Return (TypeOf element Is ElementType) <> vInverted
+        End Function
+    End Class
+
+    Public Class ElementCategoryFilter
+        Inherits ElementFilter
+        Private vCategory As BuiltInCategory
+        Private vInverted As Boolean
+        Public Sub New(category As BuiltInCategory)
+            vCategory = category
+        End Sub
+        Public Sub New(category As BuiltInCategory, inverted As Boolean)
+            vCategory = category
+            vInverted = inverted
+        End Sub
+        Public Sub New(categoryId As ElementId)
+            vCategory = CType(CInt(categoryId.Value), BuiltInCategory)
+        End Sub
+        Public Overrides Function PassesFilter(element As Element) As Boolean
+            Return (element.Category IsNot Nothing AndAlso element.Category.BuiltInCategory = vCategory) <> vInverted
+        End Function
+    End Class
+
+    Public Class ElementClassFilter
+        Inherits ElementFilter
+        Private vType As Type
+        Private vInverted As Boolean
+        Public Sub New(type As Type)
+            vType = type
+        End Sub
+        Public Sub New(type As Type, inverted As Boolean)
+            vType = type
+            vInverted = inverted
+        End Sub
+        Public Overrides Function PassesFilter(element As Element) As Boolean
+            Return vType.IsInstanceOfType(element) <> vInverted
+        End Function
+    End Class
+
+    Public Class LogicalOrFilter
+        Inherits ElementFilter
+        Private vFilters As List(Of ElementFilter)
+        Public Sub New(filter1 As ElementFilter, filter2 As ElementFilter)
+            vFilters = New List(Of ElementFilter) From {filter1, filter2}
+        End Sub
+        Public Sub New(filters As IList(Of ElementFilter))
+            vFilters = filters.ToList()
+        End Sub
+        Public Overrides Function PassesFilter(element As Element) As Boolean
+            Return vFilters.Any(Function(f) f.PassesFilter(element))
+        End Function
+    End Class
+
+    ''' The filters narrow the collector in place (as in Revit); UnionWith widens it with another
+    ''' collector's elements. As in Revit, reading needs at least one filter applied.
+    Public Class FilteredElementCollector
+        Implements IEnumerable(Of Element)
+        Private vDocument As Document
+        Private vTest As Func(Of Element, Boolean)
+
+        Public Sub New(document As Document)
+            vDocument = document
+        End Sub
+
+        Private Function Narrow(test As Func(Of Element, Boolean)) As FilteredElementCollector
+            Dim prev = vTest
+            vTest = If(prev Is Nothing, test, Function(e) prev(e) AndAlso test(e))
+            Return Me
+        End Function
+
+        Public Function WherePasses(filter As ElementFilter) As FilteredElementCollector
+            Return Narrow(AddressOf filter.PassesFilter)
+        End Function
+        Public Function OfClass(type As Type) As FilteredElementCollector
+            Return WherePasses(New ElementClassFilter(type))
+        End Function
+        Public Function OfCategory(category As BuiltInCategory) As FilteredElementCollector
+            Return WherePasses(New ElementCategoryFilter(category))
+        End Function
+        Public Function WhereElementIsElementType() As FilteredElementCollector
+            Return WherePasses(New ElementIsElementTypeFilter())
+        End Function
+        Public Function WhereElementIsNotElementType() As FilteredElementCollector
+            Return WherePasses(New ElementIsElementTypeFilter(True))
+        End Function
+        Public Function UnionWith(other As FilteredElementCollector) As FilteredElementCollector
+            Dim a = Test(), b = other.Test()
+            vTest = Function(e) a(e) OrElse b(e)
+            Return Me
+        End Function
+
+        Private Function Test() As Func(Of Element, Boolean)
+            If vTest Is Nothing Then Throw New InvalidOperationException("The collector does not have a filter applied.")
+            Return vTest
+        End Function
+
+        Public Function ToElements() As IList(Of Element)
+            Dim t = Test()
+            Return vDocument.Elements.Where(t).ToList()
+        End Function
+        Public Function ToElementIds() As ICollection(Of ElementId)
+            Return ToElements().Select(Function(e) e.Id).ToList()
+        End Function
+        Public Function FirstElement() As Element
+            Return ToElements().FirstOrDefault()
+        End Function
+        Public Function GetEnumerator() As IEnumerator(Of Element) Implements IEnumerable(Of Element).GetEnumerator
+            Return ToElements().GetEnumerator()
+        End Function
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
+    End Class
+
+End Namespace

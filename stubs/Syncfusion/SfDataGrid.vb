@@ -1,0 +1,11 @@
+' Stands in for Syncfusion WPF data grid (Syncfusion.UI.Xaml.Grid.SfDataGrid): a WPF DataGrid
+' showing its ItemsSource with generated columns and multi-row selection (SelectedItems).
+Imports System.Windows.Controls
+
+Namespace Syncfusion.UI.Xaml.Grid
+
+    Public Class SfDataGrid
+        Inherits DataGrid
+    End Class
+
+End Namespace
