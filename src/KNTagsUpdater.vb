@@ -16,7 +16,7 @@ Public Class KNTagsUpdater
         For Each id As ElementId In data.GetAddedElementIds()
             Dim tag As IndependentTag = TryCast(doc.GetElement(id), IndependentTag)
             If tag Is Nothing Then Continue For
-            Dim holder As Element = keynoteHolder(doc, tag, keynoteType())
+            Dim holder As Element = keynoteHolder(doc, tag, SharedVM.UserSelectedKNType)
             If keynoteParameter(holder) Is Nothing Then Continue For
 
             ' Long keynotes are the "number." rows of the keynote table.
@@ -29,18 +29,6 @@ Public Class KNTagsUpdater
             Exit For
         Next
     End Sub
-
-    ''' <summary>
-    ''' The keynote type the drop posted ("Element", "Material" or "User"); Element before sign-in.
-    ''' </summary>
-    Private Function keynoteType() As String
-        If SharedVM Is Nothing Then Return "Element"
-        Return selectedKNType()
-    End Function
-
-    Private Function selectedKNType() As String
-        Return SharedVM.UserSelectedKNType
-    End Function
 
     Private Function keynoteHolder(doc As Document, tag As IndependentTag, knType As String) As Element
         If knType = "User" Then Return tag

@@ -7,10 +7,6 @@ Namespace DevExpress.Xpf.Bars
 
     Public Class ItemClickEventArgs
         Inherits RoutedEventArgs
-        Public Sub New(item As BarItem)
-            Me.Item = item
-        End Sub
-        Public ReadOnly Property Item As BarItem
     End Class
 
     Public Delegate Sub ItemClickEventHandler(sender As Object, e As ItemClickEventArgs)
@@ -27,7 +23,7 @@ Namespace DevExpress.Xpf.Bars
         End Sub
 
         Protected Friend Overridable Sub PerformClick()
-            RaiseEvent ItemClick(Me, New ItemClickEventArgs(Me))
+            RaiseEvent ItemClick(Me, New ItemClickEventArgs())
         End Sub
 
         Protected ReadOnly Property HasItemClickHandlers As Boolean

@@ -100,6 +100,30 @@ Namespace Autodesk.Revit.DB
         End Function
     End Class
 
+    Public Class UpdaterInfo
+        Private vName As String, vInfo As String, vOptional As Boolean
+        Friend Sub New(updater As IUpdater, isOptional As Boolean)
+            vName = updater.GetUpdaterName()
+            vInfo = updater.GetAdditionalInformation()
+            vOptional = isOptional
+        End Sub
+        Public ReadOnly Property UpdaterName As String
+            Get
+                Return vName
+            End Get
+        End Property
+        Public ReadOnly Property AdditionalInformation As String
+            Get
+                Return vInfo
+            End Get
+        End Property
+        Public ReadOnly Property IsOptional As Boolean
+            Get
+                Return vOptional
+            End Get
+        End Property
+    End Class
+
     ''' Registered updaters live for the session. On Commit each updater whose triggers match the
     ''' transaction's changes is executed once; its own writes apply directly and trigger nothing.
     Public NotInheritable Class UpdaterRegistry
@@ -145,6 +169,9 @@ Namespace Autodesk.Revit.DB
         Public Shared Function IsUpdaterRegistered(id As UpdaterId, document As Document) As Boolean
             Dim r = Find(id)
             Return r IsNot Nothing AndAlso (r.Document Is Nothing OrElse r.Document Is document)
+        End Function
+        Public Shared Function GetRegisteredUpdaterInfos() As IList(Of UpdaterInfo)
+            Return vRegs.Select(Function(r) New UpdaterInfo(r.Updater, r.IsOptional)).ToList()
         End Function
         Public Shared Sub SetIsUpdaterOptional(id As UpdaterId, isOptional As Boolean)
             Registered(id).IsOptional = isOptional

@@ -30,7 +30,6 @@ Namespace Syncfusion.UI.Xaml.TreeView
 
     Public Class ItemContextMenuInfo
         Public Property Node As TreeViewNode
-        Public Property TreeView As SfTreeView
     End Class
 
     Public Class ItemContextMenuOpeningEventArgs
@@ -43,18 +42,16 @@ Namespace Syncfusion.UI.Xaml.TreeView
 
     Public Class ItemSelectionChangingEventArgs
         Inherits EventArgs
-        Public Sub New(added As List(Of Object), removed As List(Of Object))
+        Public Sub New(added As List(Of Object))
             AddedItems = added
-            RemovedItems = removed
         End Sub
         Public ReadOnly Property AddedItems As List(Of Object)
-        Public ReadOnly Property RemovedItems As List(Of Object)
     End Class
 
     Public Class ItemSelectionChangedEventArgs
         Inherits ItemSelectionChangingEventArgs
-        Public Sub New(added As List(Of Object), removed As List(Of Object))
-            MyBase.New(added, removed)
+        Public Sub New(added As List(Of Object))
+            MyBase.New(added)
         End Sub
     End Class
 
@@ -138,7 +135,6 @@ Namespace Syncfusion.UI.Xaml.TreeView
         End Sub
 
         Public ReadOnly Property Nodes As New TreeViewNodeCollection
-        Public ReadOnly Property SelectedItems As New ObservableCollection(Of Object)
         Public Property ItemContextMenu As ContextMenu
 
         Public Shadows Property ItemsSource As IEnumerable
@@ -189,10 +185,6 @@ Namespace Syncfusion.UI.Xaml.TreeView
 
         Public Sub ExpandAll()
             SetExpanded(Nodes, True)
-        End Sub
-
-        Public Sub CollapseAll()
-            SetExpanded(Nodes, False)
         End Sub
 
         Private Shared Sub SetExpanded(nodes As TreeViewNodeCollection, value As Boolean)
@@ -311,7 +303,9 @@ Namespace Syncfusion.UI.Xaml.TreeView
 
         Friend Function MeasureNodeHeight(node As TreeViewNode) As Double
             Dim presenter As New ContentPresenter With {.Content = node.Content, .ContentTemplate = NodeTemplate()}
-            presenter.Measure(New Size(If(ActualWidth > 0, ActualWidth, Double.PositiveInfinity), Double.PositiveInfinity))
+            ' Each level is indented by one 19-pixel expander column.
+            Dim width = ActualWidth - 19 * (node.Level + 1)
+            presenter.Measure(New Size(If(width > 0, width, Double.PositiveInfinity), Double.PositiveInfinity))
             Return presenter.DesiredSize.Height
         End Function
 
@@ -348,17 +342,12 @@ Namespace Syncfusion.UI.Xaml.TreeView
 #Region "Events from WPF input"
         Protected Overrides Sub OnSelectedItemChanged(e As RoutedPropertyChangedEventArgs(Of Object))
             MyBase.OnSelectedItemChanged(e)
-            Dim oldNode = TryCast(e.OldValue, TreeViewNode)
             Dim newNode = TryCast(e.NewValue, TreeViewNode)
-            SelectedItems.Clear()
             ' A selection cleared because its node was removed is not a user's selection.
             If newNode Is Nothing Then Return
-            SelectedItems.Add(newNode.Content)
             Dim added As New List(Of Object) From {newNode.Content}
-            Dim removed As New List(Of Object)
-            If oldNode IsNot Nothing Then removed.Add(oldNode.Content)
-            RaiseEvent SelectionChanging(Me, New ItemSelectionChangingEventArgs(added, removed))
-            RaiseEvent SelectionChanged(Me, New ItemSelectionChangedEventArgs(added, removed))
+            RaiseEvent SelectionChanging(Me, New ItemSelectionChangingEventArgs(added))
+            RaiseEvent SelectionChanged(Me, New ItemSelectionChangedEventArgs(added))
         End Sub
 
         Protected Overrides Sub OnMouseDoubleClick(e As MouseButtonEventArgs)
@@ -370,7 +359,7 @@ Namespace Syncfusion.UI.Xaml.TreeView
         Protected Overrides Sub OnMouseRightButtonUp(e As MouseButtonEventArgs)
             Dim container = ContainerAt(e.OriginalSource)
             If container IsNot Nothing AndAlso ItemContextMenu IsNot Nothing Then
-                Dim info As New ItemContextMenuInfo With {.Node = container.Node, .TreeView = Me}
+                Dim info As New ItemContextMenuInfo With {.Node = container.Node}
                 Dim args As New ItemContextMenuOpeningEventArgs(info)
                 RaiseEvent ItemContextMenuOpening(Me, args)
                 If Not args.Cancel Then
