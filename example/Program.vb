@@ -23,6 +23,7 @@ Module Program
 
         Dim result As Result = app.OnStartup(uiApp)
         Console.WriteLine("OnStartup returned " & result.ToString())
+        If result <> Result.Succeeded Then Console.WriteLine("OnStartup stopped early; the journal below says where (without WPF, as under Mono: at the ribbon icons).")
 
         For Each panel As RibbonPanel In uiApp.GetRibbonPanels()
             Console.WriteLine("Ribbon panel '" & panel.Name & "': " & String.Join(", ", panel.GetItems().Select(Function(i) i.Name)))
