@@ -23,8 +23,6 @@ Namespace Autodesk.Revit.ApplicationServices
         End Sub
 
         Public ReadOnly Property VersionNumber As String = "2026"
-        Public ReadOnly Property VersionName As String = "Autodesk Revit 2026"
-        Public ReadOnly Property VersionBuild As String = "26.0.0.0"
         ''' The signed-in Revit user (settable in the stand-in).
         Public Property Username As String = Environment.UserName
 

@@ -61,21 +61,6 @@ Namespace Autodesk.Revit.DB
                 Return False
             End Get
         End Property
-        Public ReadOnly Property IsModifiable As Boolean
-            Get
-                Return OpenTransaction IsNot Nothing
-            End Get
-        End Property
-        Public ReadOnly Property IsReadOnly As Boolean
-            Get
-                Return False
-            End Get
-        End Property
-        Public ReadOnly Property IsValidObject As Boolean
-            Get
-                Return vApplication.OpenDocuments.Contains(Me)
-            End Get
-        End Property
         Public ReadOnly Property ProjectInformation As ProjectInfo
             Get
                 Return vProjectInfo
@@ -129,21 +114,6 @@ Namespace Autodesk.Revit.DB
             t.Modified(e.Id).Add(If(parameterId, ElementId.InvalidElementId))
             t.Undo.Add(undo)
         End Sub
-
-        Public Function Delete(elementId As ElementId) As ICollection(Of ElementId)
-            Dim e = GetElement(elementId)
-            If e Is Nothing Then Throw New ArgumentException("The element does not exist in this document.")
-            Dim index = vElements.IndexOf(e)
-            RemoveElement(e)
-            If OpenTransaction IsNot Nothing AndAlso Not InUpdaters Then
-                OpenTransaction.Deleted.Add(e)
-                OpenTransaction.Undo.Add(Sub()
-                                             vElements.Insert(index, e)
-                                             vById(e.Id) = e
-                                         End Sub)
-            End If
-            Return New List(Of ElementId) From {elementId}
-        End Function
 
         ''' Stand-in only: announces family (built in this document with New Family / New FamilySymbol) as
         ''' loaded, raising FamilyLoadedIntoDocument as Revit does after loading a family file.
@@ -225,7 +195,7 @@ Namespace Autodesk.Revit.DB
     End Enum
 
     ''' One open transaction per document. Commit runs the registered updaters whose triggers match
-    ''' the elements added, changed or deleted in it; RollBack undoes those changes.
+    ''' the elements added or changed in it; RollBack undoes those changes.
     Public Class Transaction
         Implements IDisposable
         Private vDocument As Document
@@ -233,7 +203,6 @@ Namespace Autodesk.Revit.DB
         Private vStatus As TransactionStatus = TransactionStatus.Uninitialized
         Friend ReadOnly Added As New List(Of ElementId)
         Friend ReadOnly Modified As New Dictionary(Of ElementId, HashSet(Of ElementId))
-        Friend ReadOnly Deleted As New List(Of Element)
         Friend ReadOnly Undo As New List(Of Action)
 
         Public Sub New(document As Document)

@@ -9,19 +9,9 @@ Namespace Autodesk.Revit.DB.Events
 
     Public Class RevitAPIEventArgs
         Inherits EventArgs
-        Private vCancellable As Boolean
         Protected vCancelled As Boolean
-        Friend Sub New(cancellable As Boolean)
-            vCancellable = cancellable
+        Friend Sub New()
         End Sub
-        Public ReadOnly Property Cancellable As Boolean
-            Get
-                Return vCancellable
-            End Get
-        End Property
-        Public Function IsCancellable() As Boolean
-            Return vCancellable
-        End Function
         Public Function IsCancelled() As Boolean
             Return vCancelled
         End Function
@@ -29,9 +19,6 @@ Namespace Autodesk.Revit.DB.Events
 
     Public Class RevitAPIPreEventArgs
         Inherits RevitAPIEventArgs
-        Friend Sub New()
-            MyBase.New(True)
-        End Sub
         Public Sub Cancel()
             vCancelled = True
         End Sub
@@ -41,7 +28,6 @@ Namespace Autodesk.Revit.DB.Events
         Inherits RevitAPIEventArgs
         Private vStatus As RevitAPIEventStatus
         Friend Sub New(status As RevitAPIEventStatus)
-            MyBase.New(False)
             vStatus = status
         End Sub
         Public ReadOnly Property Status As RevitAPIEventStatus
@@ -53,9 +39,6 @@ Namespace Autodesk.Revit.DB.Events
 
     Public Class ApplicationInitializedEventArgs
         Inherits RevitAPIEventArgs
-        Friend Sub New()
-            MyBase.New(False)
-        End Sub
     End Class
 
     Public Class DocumentOpeningEventArgs
@@ -67,11 +50,6 @@ Namespace Autodesk.Revit.DB.Events
         Public ReadOnly Property PathName As String
             Get
                 Return vPathName
-            End Get
-        End Property
-        Public ReadOnly Property DocumentType As DocumentType
-            Get
-                Return If(vPathName.EndsWith(".rfa", StringComparison.OrdinalIgnoreCase), DocumentType.Family, DocumentType.Project)
             End Get
         End Property
     End Class
@@ -99,11 +77,6 @@ Namespace Autodesk.Revit.DB.Events
         Public ReadOnly Property Document As Document
             Get
                 Return vDocument
-            End Get
-        End Property
-        Public ReadOnly Property DocumentId As Integer
-            Get
-                Return vDocument.GetHashCode()
             End Get
         End Property
     End Class
@@ -141,28 +114,11 @@ Namespace Autodesk.Revit.DB.Events
                 Return vFamily.Name
             End Get
         End Property
-        Public ReadOnly Property FamilyPath As String
-            Get
-                Return ""
-            End Get
-        End Property
         Public ReadOnly Property NewFamilyId As ElementId
             Get
                 Return vFamily.Id
             End Get
         End Property
-        Public ReadOnly Property OriginalFamilyId As ElementId
-            Get
-                Return ElementId.InvalidElementId
-            End Get
-        End Property
     End Class
 
-End Namespace
-
-Namespace Autodesk.Revit.DB
-    Public Enum DocumentType
-        Project = 0
-        Family = 1
-    End Enum
 End Namespace

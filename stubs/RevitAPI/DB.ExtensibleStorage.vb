@@ -32,11 +32,6 @@ Namespace Autodesk.Revit.DB.ExtensibleStorage
                 Return vSchema
             End Get
         End Property
-        Public ReadOnly Property IsValidObject As Boolean
-            Get
-                Return True
-            End Get
-        End Property
     End Class
 
     Public Class FieldBuilder
@@ -117,11 +112,6 @@ Namespace Autodesk.Revit.DB.ExtensibleStorage
                 Return s
             End SyncLock
         End Function
-        Public Shared Function ListSchemas() As IList(Of Schema)
-            SyncLock vAll
-                Return vAll.Values.ToList()
-            End SyncLock
-        End Function
 
         Public ReadOnly Property GUID As Guid
             Get
@@ -133,16 +123,8 @@ Namespace Autodesk.Revit.DB.ExtensibleStorage
                 Return vName
             End Get
         End Property
-        Public ReadOnly Property IsValidObject As Boolean
-            Get
-                Return True
-            End Get
-        End Property
         Public Function GetField(fieldName As String) As Field
             Return vFields.FirstOrDefault(Function(f) f.FieldName = fieldName)
-        End Function
-        Public Function ListFields() As IList(Of Field)
-            Return vFields.ToList()
         End Function
     End Class
 
@@ -169,11 +151,6 @@ Namespace Autodesk.Revit.DB.ExtensibleStorage
         Public ReadOnly Property Schema As Schema
             Get
                 Return vSchema
-            End Get
-        End Property
-        Public ReadOnly Property SchemaGUID As Guid
-            Get
-                Return If(vSchema Is Nothing, Guid.Empty, vSchema.GUID)
             End Get
         End Property
         Public Function IsValid() As Boolean

@@ -30,11 +30,6 @@ Namespace Autodesk.Revit.DB
         OutOfDate = 1
     End Enum
 
-    Public Enum LoadOperationType
-        Automatic = 0
-        Explicit = 1
-    End Enum
-
     Public Class ExternalResourceReference
         Private vServerId As Guid
         Private vInfo As Dictionary(Of String, String)
@@ -61,16 +56,8 @@ Namespace Autodesk.Revit.DB
                 Return vInSessionPath
             End Get
         End Property
-        Public ReadOnly Property IsValidObject As Boolean
-            Get
-                Return True
-            End Get
-        End Property
         Public Function GetReferenceInformation() As IDictionary(Of String, String)
             Return New Dictionary(Of String, String)(vInfo)
-        End Function
-        Public Function HasValidDisplayPath() As Boolean
-            Return vInSessionPath <> ""
         End Function
         ''' The last part of the in-session path, e.g. "name.txt" of "Server://folder/name.txt".
         Public Function GetResourceShortDisplayName() As String
@@ -79,20 +66,8 @@ Namespace Autodesk.Revit.DB
     End Class
 
     Public Class ExternalResourceLoadContext
-        Private vOperation As LoadOperationType
-        Private vCurrent As ExternalResourceReference
-        Friend Sub New(operation As LoadOperationType, current As ExternalResourceReference)
-            vOperation = operation
-            vCurrent = current
+        Friend Sub New()
         End Sub
-        Public ReadOnly Property LoadOperationType As LoadOperationType
-            Get
-                Return vOperation
-            End Get
-        End Property
-        Public Function GetCurrentlyLoadedReference() As ExternalResourceReference
-            Return vCurrent
-        End Function
     End Class
 
     Public Class ExternalResourceLoadContent
@@ -109,11 +84,6 @@ Namespace Autodesk.Revit.DB
                 End If
                 vStatus = value
             End Set
-        End Property
-        Public ReadOnly Property IsValidObject As Boolean
-            Get
-                Return True
-            End Get
         End Property
         Friend Overridable Function IsComplete() As Boolean
             Return True
@@ -163,9 +133,6 @@ Namespace Autodesk.Revit.DB
         Friend Sub New(entries As IEnumerable(Of KeyBasedTreeEntry))
             vEntries = entries.ToList()
         End Sub
-        Public Function FindEntry(key As String) As KeyBasedTreeEntry
-            Return vEntries.FirstOrDefault(Function(e) e.Key = key)
-        End Function
         Public Function GetEnumerator() As IEnumerator(Of KeyBasedTreeEntry) Implements IEnumerable(Of KeyBasedTreeEntry).GetEnumerator
             Return vEntries.GetEnumerator()
         End Function
@@ -204,7 +171,7 @@ Namespace Autodesk.Revit.DB
         Inherits ExternalResourceLoadContent
         Private ReadOnly vAdded As New List(Of KeyBasedTreeEntry)
         Private vEntries As KeyBasedTreeEntries
-        Private vResults As New KeyBasedTreeEntriesLoadResults()
+        Private ReadOnly vResults As New KeyBasedTreeEntriesLoadResults()
 
         Public Function AddEntry(entry As KeyBasedTreeEntry) As Boolean
             If entry Is Nothing Then Throw New ArgumentNullException("entry")
@@ -225,16 +192,8 @@ Namespace Autodesk.Revit.DB
         Public Function GetEntries() As KeyBasedTreeEntries
             Return vEntries
         End Function
-        Public Function GetLoadResults() As KeyBasedTreeEntriesLoadResults
+        Friend Function GetLoadResults() As KeyBasedTreeEntriesLoadResults
             Return vResults
-        End Function
-        Public Sub Reset()
-            vAdded.Clear()
-            vEntries = Nothing
-            vResults = New KeyBasedTreeEntriesLoadResults()
-        End Sub
-        Public Shared Function IsEntriesBuilt(content As KeyBasedTreeEntriesLoadContent) As Boolean
-            Return content.vEntries IsNot Nothing
         End Function
         Friend Overrides Function IsComplete() As Boolean
             Return vEntries IsNot Nothing
@@ -293,7 +252,7 @@ Namespace Autodesk.Revit.DB
             If server Is Nothing OrElse Not server.SupportsExternalResourceType(vType) OrElse Not server.IsResourceWellFormed(desiredResourceReference) Then
                 Throw New ArgumentException("The server referenced by the ExternalResourceReference does not exist, does not support this resource type, or does not accept the reference.")
             End If
-            Return Load(server, desiredResourceReference, loadResults, LoadOperationType.Explicit)
+            Return Load(server, desiredResourceReference, loadResults)
         End Function
 
         Public Function Reload(loadResults As KeyBasedTreeEntriesLoadResults) As ExternalResourceLoadStatus
@@ -304,7 +263,7 @@ Namespace Autodesk.Revit.DB
                 Return ExternalResourceLoadStatus.Failure
             End If
             If server.GetResourceVersionStatus(vReference) = ResourceVersionStatus.Current Then Return ExternalResourceLoadStatus.ResourceAlreadyCurrent
-            Return Load(server, vReference, loadResults, LoadOperationType.Explicit)
+            Return Load(server, vReference, loadResults)
         End Function
 
         Private Shared Function FindServer(reference As ExternalResourceReference) As IExternalResourceServer
@@ -312,9 +271,9 @@ Namespace Autodesk.Revit.DB
             Return TryCast(service.GetServer(reference.ServerId), IExternalResourceServer)
         End Function
 
-        Private Function Load(server As IExternalResourceServer, reference As ExternalResourceReference, loadResults As KeyBasedTreeEntriesLoadResults, operation As LoadOperationType) As ExternalResourceLoadStatus
+        Private Function Load(server As IExternalResourceServer, reference As ExternalResourceReference, loadResults As KeyBasedTreeEntriesLoadResults) As ExternalResourceLoadStatus
             Dim content As New KeyBasedTreeEntriesLoadContent()
-            server.LoadResource(Guid.NewGuid(), vType, reference, New ExternalResourceLoadContext(operation, vReference), content)
+            server.LoadResource(Guid.NewGuid(), vType, reference, New ExternalResourceLoadContext(), content)
             If loadResults IsNot Nothing Then loadResults.AddFrom(content.GetLoadResults())
             If content.LoadStatus <> ExternalResourceLoadStatus.Success Then
                 Return If(content.LoadStatus = ExternalResourceLoadStatus.Uninitialized, ExternalResourceLoadStatus.Failure, content.LoadStatus)

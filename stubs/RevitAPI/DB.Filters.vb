@@ -33,9 +33,6 @@ Namespace Autodesk.Revit.DB
             vCategory = category
             vInverted = inverted
         End Sub
-        Public Sub New(categoryId As ElementId)
-            vCategory = CType(CInt(categoryId.Value), BuiltInCategory)
-        End Sub
         Public Overrides Function PassesFilter(element As Element) As Boolean
             Return (element.Category IsNot Nothing AndAlso element.Category.BuiltInCategory = vCategory) <> vInverted
         End Function
@@ -94,15 +91,6 @@ Namespace Autodesk.Revit.DB
         Public Function OfClass(type As Type) As FilteredElementCollector
             Return WherePasses(New ElementClassFilter(type))
         End Function
-        Public Function OfCategory(category As BuiltInCategory) As FilteredElementCollector
-            Return WherePasses(New ElementCategoryFilter(category))
-        End Function
-        Public Function WhereElementIsElementType() As FilteredElementCollector
-            Return WherePasses(New ElementIsElementTypeFilter())
-        End Function
-        Public Function WhereElementIsNotElementType() As FilteredElementCollector
-            Return WherePasses(New ElementIsElementTypeFilter(True))
-        End Function
         Public Function UnionWith(other As FilteredElementCollector) As FilteredElementCollector
             Dim a = Test(), b = other.Test()
             vTest = Function(e) a(e) OrElse b(e)
@@ -117,12 +105,6 @@ Namespace Autodesk.Revit.DB
         Public Function ToElements() As IList(Of Element)
             Dim t = Test()
             Return vDocument.Elements.Where(t).ToList()
-        End Function
-        Public Function ToElementIds() As ICollection(Of ElementId)
-            Return ToElements().Select(Function(e) e.Id).ToList()
-        End Function
-        Public Function FirstElement() As Element
-            Return ToElements().FirstOrDefault()
         End Function
         Public Function GetEnumerator() As IEnumerator(Of Element) Implements IEnumerable(Of Element).GetEnumerator
             Return ToElements().GetEnumerator()

@@ -43,8 +43,6 @@ Namespace Autodesk.Revit.DB
         Friend Enum Kind
             Any
             Addition
-            Deletion
-            Geometry
             Parameter
         End Enum
         Friend ReadOnly What As Kind
@@ -74,7 +72,6 @@ Namespace Autodesk.Revit.DB
         Private vDocument As Document
         Friend ReadOnly Added As New List(Of ElementId)
         Friend ReadOnly Modified As New List(Of ElementId)
-        Friend ReadOnly Deleted As New List(Of ElementId)
         Friend ReadOnly Triggered As New List(Of Tuple(Of ElementId, ChangeType))
         Friend Sub New(document As Document)
             vDocument = document
@@ -92,34 +89,19 @@ Namespace Autodesk.Revit.DB
         Public Function GetModifiedElementIds() As ICollection(Of ElementId)
             Return Modified.ToList()
         End Function
-        Public Function GetDeletedElementIds() As ICollection(Of ElementId)
-            Return Deleted.ToList()
-        End Function
         Public Function IsChangeTriggered(id As ElementId, changeType As ChangeType) As Boolean
             Return Triggered.Any(Function(t) t.Item1 = id AndAlso t.Item2.Equals(changeType))
         End Function
     End Class
 
     Public Class UpdaterInfo
-        Private vName As String, vInfo As String, vOptional As Boolean
-        Friend Sub New(updater As IUpdater, isOptional As Boolean)
+        Private vName As String
+        Friend Sub New(updater As IUpdater)
             vName = updater.GetUpdaterName()
-            vInfo = updater.GetAdditionalInformation()
-            vOptional = isOptional
         End Sub
         Public ReadOnly Property UpdaterName As String
             Get
                 Return vName
-            End Get
-        End Property
-        Public ReadOnly Property AdditionalInformation As String
-            Get
-                Return vInfo
-            End Get
-        End Property
-        Public ReadOnly Property IsOptional As Boolean
-            Get
-                Return vOptional
             End Get
         End Property
     End Class
@@ -129,9 +111,8 @@ Namespace Autodesk.Revit.DB
     Public NotInheritable Class UpdaterRegistry
         Private Class Registration
             Public Updater As IUpdater
-            Public Document As Document
             Public IsOptional As Boolean
-            Public ReadOnly Triggers As New List(Of Tuple(Of Document, ElementFilter, ChangeType))
+            Public ReadOnly Triggers As New List(Of Tuple(Of ElementFilter, ChangeType))
         End Class
         Private Shared ReadOnly vRegs As New List(Of Registration)
 
@@ -147,62 +128,34 @@ Namespace Autodesk.Revit.DB
             Return r
         End Function
 
-        Public Shared Sub RegisterUpdater(updater As IUpdater)
-            RegisterUpdater(updater, Nothing, False)
-        End Sub
         Public Shared Sub RegisterUpdater(updater As IUpdater, isOptional As Boolean)
-            RegisterUpdater(updater, Nothing, isOptional)
-        End Sub
-        Public Shared Sub RegisterUpdater(updater As IUpdater, document As Document)
-            RegisterUpdater(updater, document, False)
-        End Sub
-        Public Shared Sub RegisterUpdater(updater As IUpdater, document As Document, isOptional As Boolean)
             If Find(updater.GetUpdaterId()) IsNot Nothing Then Throw New ArgumentException("An updater with this id is already registered.")
-            vRegs.Add(New Registration With {.Updater = updater, .Document = document, .IsOptional = isOptional})
-        End Sub
-        Public Shared Sub UnregisterUpdater(id As UpdaterId)
-            vRegs.Remove(Registered(id))
+            vRegs.Add(New Registration With {.Updater = updater, .IsOptional = isOptional})
         End Sub
         Public Shared Function IsUpdaterRegistered(id As UpdaterId) As Boolean
             Return Find(id) IsNot Nothing
         End Function
-        Public Shared Function IsUpdaterRegistered(id As UpdaterId, document As Document) As Boolean
-            Dim r = Find(id)
-            Return r IsNot Nothing AndAlso (r.Document Is Nothing OrElse r.Document Is document)
-        End Function
         Public Shared Function GetRegisteredUpdaterInfos() As IList(Of UpdaterInfo)
-            Return vRegs.Select(Function(r) New UpdaterInfo(r.Updater, r.IsOptional)).ToList()
+            Return vRegs.Select(Function(r) New UpdaterInfo(r.Updater)).ToList()
         End Function
         Public Shared Sub SetIsUpdaterOptional(id As UpdaterId, isOptional As Boolean)
             Registered(id).IsOptional = isOptional
         End Sub
         Public Shared Sub AddTrigger(id As UpdaterId, filter As ElementFilter, change As ChangeType)
-            Registered(id).Triggers.Add(Tuple.Create(CType(Nothing, Document), filter, change))
-        End Sub
-        Public Shared Sub AddTrigger(id As UpdaterId, document As Document, filter As ElementFilter, change As ChangeType)
-            Registered(id).Triggers.Add(Tuple.Create(document, filter, change))
-        End Sub
-        Public Shared Sub RemoveAllTriggers(id As UpdaterId)
-            Registered(id).Triggers.Clear()
+            Registered(id).Triggers.Add(Tuple.Create(filter, change))
         End Sub
 
         Friend Shared Sub ExecuteUpdaters(document As Document, t As Transaction)
             document.InUpdaters = True
             Try
                 For Each r In vRegs.ToList()
-                    If r.Document IsNot Nothing AndAlso r.Document IsNot document Then Continue For
                     Dim data As New UpdaterData(document)
                     For Each trig In r.Triggers
-                        If trig.Item1 IsNot Nothing AndAlso trig.Item1 IsNot document Then Continue For
-                        Dim filter = trig.Item2, change = trig.Item3
+                        Dim filter = trig.Item1, change = trig.Item2
                         Select Case change.What
                             Case ChangeType.Kind.Addition
                                 For Each id In t.Added
                                     If filter.PassesFilter(document, id) Then data.Add(data.Added, id, change)
-                                Next
-                            Case ChangeType.Kind.Deletion
-                                For Each e In t.Deleted
-                                    If filter.PassesFilter(e) Then data.Add(data.Deleted, e.Id, change)
                                 Next
                             Case ChangeType.Kind.Any, ChangeType.Kind.Parameter
                                 For Each kv In t.Modified

@@ -84,11 +84,6 @@ Namespace Autodesk.Revit.DB
                 Return vValue
             End Get
         End Property
-        Public ReadOnly Property IntegerValue As Integer
-            Get
-                Return CInt(vValue)
-            End Get
-        End Property
         Public Overloads Function Equals(other As ElementId) As Boolean Implements IEquatable(Of ElementId).Equals
             Return other IsNot Nothing AndAlso other.vValue = vValue
         End Function
@@ -178,24 +173,8 @@ Namespace Autodesk.Revit.DB
                 Return vId
             End Get
         End Property
-        Public ReadOnly Property Element As Element
-            Get
-                Return vElement
-            End Get
-        End Property
-        Public ReadOnly Property IsReadOnly As Boolean
-            Get
-                Return vReadOnly
-            End Get
-        End Property
-        Public ReadOnly Property HasValue As Boolean
-            Get
-                Return vValue IsNot Nothing
-            End Get
-        End Property
         Public ReadOnly Property StorageType As StorageType
             Get
-                If TypeOf vValue Is Integer Then Return StorageType.Integer
                 If TypeOf vValue Is ElementId Then Return StorageType.ElementId
                 Return StorageType.String
             End Get
@@ -203,19 +182,10 @@ Namespace Autodesk.Revit.DB
         Public Function AsString() As String
             Return TryCast(vValue, String)
         End Function
-        Public Function AsValueString() As String
-            Return If(vValue Is Nothing, Nothing, vValue.ToString())
-        End Function
-        Public Function AsInteger() As Integer
-            Return If(TypeOf vValue Is Integer, CInt(vValue), 0)
-        End Function
         Public Function AsElementId() As ElementId
             Return If(TryCast(vValue, ElementId), ElementId.InvalidElementId)
         End Function
         Public Function [Set](value As String) As Boolean
-            Return SetValue(value)
-        End Function
-        Public Function [Set](value As Integer) As Boolean
             Return SetValue(value)
         End Function
         Public Function [Set](value As ElementId) As Boolean
@@ -260,11 +230,6 @@ Namespace Autodesk.Revit.DB
                 Return vId
             End Get
         End Property
-        Public ReadOnly Property IsValidObject As Boolean
-            Get
-                Return vDocument.GetElement(vId) Is Me
-            End Get
-        End Property
         Public Overridable Property Name As String
             Get
                 Return vName
@@ -297,12 +262,6 @@ Namespace Autodesk.Revit.DB
         Public Function LookupParameter(name As String) As Parameter
             Return vParameters.FirstOrDefault(Function(p) p.Definition.Name = name)
         End Function
-        Public ReadOnly Property Parameter(parameterId As BuiltInParameter) As Parameter
-            Get
-                Dim id As New ElementId(parameterId)
-                Return vParameters.FirstOrDefault(Function(p) p.Id = id)
-            End Get
-        End Property
 
         ''' Stand-in only: gives this element a parameter (Revit's come from categories and bindings).
         Public Function AddParameter(name As String, Optional value As Object = Nothing, Optional isReadOnly As Boolean = False) As Parameter
@@ -337,9 +296,6 @@ Namespace Autodesk.Revit.DB
             vDocument.RecordChange(Me, Nothing, Sub() vEntities(g) = old)
             Return True
         End Function
-        Public Function GetEntitySchemaGuids() As IList(Of Guid)
-            Return vEntities.Keys.ToList()
-        End Function
 
         Public Overridable Function GetExternalResourceReference(resourceType As ExternalResourceType) As ExternalResourceReference
             Return Nothing
@@ -351,12 +307,6 @@ Namespace Autodesk.Revit.DB
         End Function
         Public Shared Function GetChangeTypeElementAddition() As ChangeType
             Return New ChangeType(ChangeType.Kind.Addition, Nothing)
-        End Function
-        Public Shared Function GetChangeTypeElementDeletion() As ChangeType
-            Return New ChangeType(ChangeType.Kind.Deletion, Nothing)
-        End Function
-        Public Shared Function GetChangeTypeGeometry() As ChangeType
-            Return New ChangeType(ChangeType.Kind.Geometry, Nothing)
         End Function
         Public Shared Function GetChangeTypeParameter(parameterId As ElementId) As ChangeType
             Return New ChangeType(ChangeType.Kind.Parameter, parameterId)
@@ -387,11 +337,6 @@ Namespace Autodesk.Revit.DB
         Public Sub New(document As Document, name As String, category As BuiltInCategory)
             MyBase.New(document, name, category)
         End Sub
-        Public ReadOnly Property FamilyCategory As Category
-            Get
-                Return Category
-            End Get
-        End Property
         Friend Sub AddSymbol(id As ElementId)
             vSymbolIds.Add(id)
         End Sub
@@ -409,11 +354,6 @@ Namespace Autodesk.Revit.DB
             vFamily = family
             family.AddSymbol(Id)
         End Sub
-        Public ReadOnly Property Family As Family
-            Get
-                Return vFamily
-            End Get
-        End Property
         Public Overrides ReadOnly Property FamilyName As String
             Get
                 Return vFamily.Name
@@ -429,11 +369,6 @@ Namespace Autodesk.Revit.DB
             MyBase.New(symbol.Document, symbol.Name, If(symbol.Category Is Nothing, BuiltInCategory.INVALID, symbol.Category.BuiltInCategory))
             vSymbol = symbol
         End Sub
-        Public ReadOnly Property Symbol As FamilySymbol
-            Get
-                Return vSymbol
-            End Get
-        End Property
         Public Overrides Function GetTypeId() As ElementId
             Return vSymbol.Id
         End Function
@@ -462,17 +397,6 @@ Namespace Autodesk.Revit.DB
         Public Function GetTaggedLocalElementIds() As ISet(Of ElementId)
             Return New HashSet(Of ElementId) From {vTagged}
         End Function
-        Public ReadOnly Property TaggedLocalElementId As ElementId
-            Get
-                Return vTagged
-            End Get
-        End Property
-        Public ReadOnly Property TagText As String
-            Get
-                Dim p = Parameter(BuiltInParameter.KEY_VALUE)
-                Return If(p Is Nothing, "", p.AsString())
-            End Get
-        End Property
     End Class
 
     Public Class ProjectInfo

@@ -8,8 +8,6 @@ Namespace Autodesk.Revit.UI.Events
         Inherits EventArgs
         Friend Sub New()
         End Sub
-        Public Sub SetRaiseWithoutDelay()
-        End Sub
     End Class
 
     ''' An add-in answers the dialog by OverrideResult; otherwise Revit shows it to the user.
@@ -23,11 +21,6 @@ Namespace Autodesk.Revit.UI.Events
         Public ReadOnly Property DialogId As String
             Get
                 Return vDialogId
-            End Get
-        End Property
-        Public ReadOnly Property Cancellable As Boolean
-            Get
-                Return True
             End Get
         End Property
         Public ReadOnly Property IsValidObject As Boolean
@@ -99,13 +92,6 @@ Namespace Autodesk.Revit.UI.Events
             MyBase.New(document, commandId)
         End Sub
         Public Property Cancel As Boolean
-    End Class
-
-    Public Class ExecutedEventArgs
-        Inherits CommandEventArgs
-        Friend Sub New(document As Document, commandId As RevitCommandId)
-            MyBase.New(document, commandId)
-        End Sub
     End Class
 
     Public Class CanExecuteEventArgs

@@ -46,33 +46,9 @@ Namespace Autodesk.Revit.UI
                 Return vApplication
             End Get
         End Property
-        Public ReadOnly Property JournalData As IDictionary(Of String, String) = New Dictionary(Of String, String)
     End Class
 
     Public Class ElementSet
-        Implements IEnumerable(Of Element)
-        Private ReadOnly vItems As New List(Of Element)
-        Public Function Insert(element As Element) As Boolean
-            If vItems.Contains(element) Then Return False
-            vItems.Add(element)
-            Return True
-        End Function
-        Public ReadOnly Property Size As Integer
-            Get
-                Return vItems.Count
-            End Get
-        End Property
-        Public ReadOnly Property IsEmpty As Boolean
-            Get
-                Return vItems.Count = 0
-            End Get
-        End Property
-        Public Function GetEnumerator() As IEnumerator(Of Element) Implements IEnumerable(Of Element).GetEnumerator
-            Return vItems.GetEnumerator()
-        End Function
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
     End Class
 
     ''' Stand-in only: the members UIControlledApplication and UIApplication share in Revit. Both views of
@@ -156,11 +132,8 @@ Namespace Autodesk.Revit.UI
         End Function
 
         Public Function CreateRibbonPanel(panelName As String) As RibbonPanel
-            Return CreateRibbonPanel("Add-Ins", panelName)
-        End Function
-        Public Function CreateRibbonPanel(tabName As String, panelName As String) As RibbonPanel
             If vApp.RibbonPanels.Any(Function(x) x.Name = panelName) Then Throw New ArgumentException("A panel named " & panelName & " already exists.")
-            Dim p As New RibbonPanel(tabName, panelName)
+            Dim p As New RibbonPanel(panelName)
             vApp.RibbonPanels.Add(p)
             Return p
         End Function
@@ -247,17 +220,13 @@ Namespace Autodesk.Revit.UI
         End Sub
 
         ''' Stand-in only: runs commandId on the active document as if the user started it: the add-in
-        ''' binding's CanExecute and BeforeExecuted handlers may stop it, its Executed handler replaces it.
+        ''' binding's CanExecute and BeforeExecuted handlers may stop it.
         ''' Returns False when it was stopped.
         Public Function ExecuteCommand(commandId As RevitCommandId) As Boolean
             Dim b = vApp.CommandBindings.FirstOrDefault(Function(x) x.RevitCommandId.Equals(commandId))
             Return b Is Nothing OrElse b.Run(vApp.ActiveDocument)
         End Function
 
-        ''' Drops data into the active view at once (no mouse here): the handler runs with the active document.
-        Public Shared Sub DoDragDrop(dropData As Object, handler As IDropHandler)
-            handler.Execute(Current.ActiveUIDocument, dropData)
-        End Sub
     End Class
 
     Public Class UIDocument
@@ -310,11 +279,6 @@ Namespace Autodesk.Revit.UI
             If handler Is Nothing Then Throw New ArgumentNullException("handler")
             Return New ExternalEvent(handler)
         End Function
-        Public ReadOnly Property IsPending As Boolean
-            Get
-                Return False
-            End Get
-        End Property
         Public Function Raise() As ExternalEventRequest
             Dim ui = UIApplication.Current
             If ui Is Nothing OrElse ui.Application IsNot Application.Current Then
@@ -354,16 +318,6 @@ Namespace Autodesk.Revit.UI
                 Return vName
             End Get
         End Property
-        Public ReadOnly Property Id As Integer
-            Get
-                Return vName.GetHashCode()
-            End Get
-        End Property
-        Public ReadOnly Property CanHaveBinding As Boolean
-            Get
-                Return True
-            End Get
-        End Property
         Public Overrides Function Equals(obj As Object) As Boolean
             Dim o = TryCast(obj, RevitCommandId)
             Return o IsNot Nothing AndAlso o.vName = vName
@@ -385,7 +339,6 @@ Namespace Autodesk.Revit.UI
         End Property
         Public Event CanExecute As EventHandler(Of CanExecuteEventArgs)
         Public Event BeforeExecuted As EventHandler(Of BeforeExecutedEventArgs)
-        Public Event Executed As EventHandler(Of ExecutedEventArgs)
 
         Friend Function Run(doc As Document) As Boolean
             Dim can As New CanExecuteEventArgs(doc, vId)
@@ -393,9 +346,7 @@ Namespace Autodesk.Revit.UI
             If Not can.CanExecute Then Return False
             Dim before As New BeforeExecutedEventArgs(doc, vId)
             RaiseEvent BeforeExecuted(Me, before)
-            If before.Cancel Then Return False
-            RaiseEvent Executed(Me, New ExecutedEventArgs(doc, vId))
-            Return True
+            Return Not before.Cancel
         End Function
     End Class
 
@@ -459,12 +410,10 @@ Namespace Autodesk.Revit.UI
 
     Public Class DockablePane
         Private vId As DockablePaneId
-        Private vTitle As String
         Private vShown As Boolean
         Friend ReadOnly Data As DockablePaneProviderData
         Friend Sub New(id As DockablePaneId, title As String, data As DockablePaneProviderData)
             vId = id
-            vTitle = title
             Me.Data = data
             vShown = data.VisibleByDefault
         End Sub
@@ -473,14 +422,6 @@ Namespace Autodesk.Revit.UI
                 Return vId
             End Get
         End Property
-        Public ReadOnly Property IsValidObject As Boolean
-            Get
-                Return True
-            End Get
-        End Property
-        Public Function GetTitle() As String
-            Return vTitle
-        End Function
         Public Function IsShown() As Boolean
             Return vShown
         End Function
@@ -529,8 +470,8 @@ Namespace Autodesk.Revit.UI
             Me.HelpType = helpType
             Me.HelpPath = helpPath
         End Sub
-        Public Property HelpType As ContextualHelpType
-        Public Property HelpPath As String
+        Friend ReadOnly HelpType As ContextualHelpType
+        Friend ReadOnly HelpPath As String
     End Class
 
     Public Class RibbonItemData
@@ -559,22 +500,15 @@ Namespace Autodesk.Revit.UI
         Private vHelp As ContextualHelp
         Friend Sub New(data As RibbonItemData)
             Name = data.Name
-            ItemText = data.Text
             ToolTip = data.ToolTip
             LongDescription = data.LongDescription
         End Sub
         Public ReadOnly Property Name As String
-        Public Property ItemText As String
         Public Property ToolTip As String
         Public Property LongDescription As String
-        Public Property Enabled As Boolean = True
-        Public Property Visible As Boolean = True
         Public Sub SetContextualHelp(contextualHelp As ContextualHelp)
             vHelp = contextualHelp
         End Sub
-        Public Function GetContextualHelp() As ContextualHelp
-            Return vHelp
-        End Function
     End Class
 
     Public Class PushButton
@@ -583,11 +517,7 @@ Namespace Autodesk.Revit.UI
         Private vLargeImage As Object, vImage As Object
         Friend Sub New(data As PushButtonData)
             MyBase.New(data)
-            AssemblyName = data.AssemblyName
-            ClassName = data.ClassName
         End Sub
-        Public Property AssemblyName As String
-        Public Property ClassName As String
         Public Property LargeImage As System.Windows.Media.ImageSource
             Get
                 Return DirectCast(vLargeImage, System.Windows.Media.ImageSource)
@@ -608,14 +538,10 @@ Namespace Autodesk.Revit.UI
 
     Public Class RibbonPanel
         Private ReadOnly vItems As New List(Of RibbonItem)
-        Friend Sub New(tabName As String, name As String)
+        Friend Sub New(name As String)
             Me.Name = name
-            Me.Title = name
-            Me.TabName = tabName
         End Sub
         Public ReadOnly Property Name As String
-        Public Property Title As String
-        Friend ReadOnly TabName As String
         Public Function AddItem(itemData As RibbonItemData) As RibbonItem
             If vItems.Any(Function(i) i.Name = itemData.Name) Then Throw New ArgumentException("An item named " & itemData.Name & " is already in the panel.")
             Dim item As RibbonItem = If(TypeOf itemData Is PushButtonData, New PushButton(DirectCast(itemData, PushButtonData)), New RibbonItem(itemData))
