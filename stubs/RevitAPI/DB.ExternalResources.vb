@@ -230,7 +230,8 @@ Namespace Autodesk.Revit.DB
     Public Class KeyBasedTreeEntryTable
         Inherits Element
         Private vType As ExternalResourceType
-        Private vReference As ExternalResourceReference
+        ' A new project's table reads Revit's own keynote file through the built-in file server.
+        Private vReference As New ExternalResourceReference(Guid.Empty, New Dictionary(Of String, String), "", "RevitKeynotes_Metric.txt")
         Private vEntries As New KeyBasedTreeEntries(New KeyBasedTreeEntry() {})
 
         Friend Sub New(document As Document, name As String, resourceType As ExternalResourceType)
