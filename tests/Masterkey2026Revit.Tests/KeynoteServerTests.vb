@@ -72,4 +72,16 @@ Public Class KeynoteServerTests
         Assert.True(KeynoteService().IsRegisteredServerId(ExtKNServer.ServerGuid))
     End Sub
 
+    <Fact>
+    Public Sub LoadServerEventRegistersTheAddInsServerAgain()
+        Dim uiApp As New Autodesk.Revit.UI.UIApplication(NewSession().ControlledApplication)
+        Dim earlier = KeynoteService().GetServer(ExtKNServer.ServerGuid)
+        SharedCode.mkServer = New ExtKNServer()
+
+        Autodesk.Revit.UI.ExternalEvent.Create(New ExtEvent_LoadMKServer()).Raise()
+
+        Assert.NotSame(earlier, SharedCode.mkServer)
+        Assert.Same(SharedCode.mkServer, KeynoteService().GetServer(ExtKNServer.ServerGuid))
+    End Sub
+
 End Class
