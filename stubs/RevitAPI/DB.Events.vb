@@ -54,21 +54,7 @@ Namespace Autodesk.Revit.DB.Events
         End Property
     End Class
 
-    Public Class DocumentOpenedEventArgs
-        Inherits RevitAPIPostEventArgs
-        Private vDocument As Document
-        Friend Sub New(document As Document)
-            MyBase.New(RevitAPIEventStatus.Succeeded)
-            vDocument = document
-        End Sub
-        Public ReadOnly Property Document As Document
-            Get
-                Return vDocument
-            End Get
-        End Property
-    End Class
-
-    Public Class DocumentClosingEventArgs
+    Public Class RevitAPIPreDocEventArgs
         Inherits RevitAPIPreEventArgs
         Private vDocument As Document
         Friend Sub New(document As Document)
@@ -81,7 +67,7 @@ Namespace Autodesk.Revit.DB.Events
         End Property
     End Class
 
-    Public Class DocumentSynchronizedWithCentralEventArgs
+    Public Class RevitAPIPostDocEventArgs
         Inherits RevitAPIPostEventArgs
         Private vDocument As Document
         Friend Sub New(document As Document)
@@ -95,20 +81,34 @@ Namespace Autodesk.Revit.DB.Events
         End Property
     End Class
 
+    Public Class DocumentOpenedEventArgs
+        Inherits RevitAPIPostDocEventArgs
+        Friend Sub New(document As Document)
+            MyBase.New(document)
+        End Sub
+    End Class
+
+    Public Class DocumentClosingEventArgs
+        Inherits RevitAPIPreDocEventArgs
+        Friend Sub New(document As Document)
+            MyBase.New(document)
+        End Sub
+    End Class
+
+    Public Class DocumentSynchronizedWithCentralEventArgs
+        Inherits RevitAPIPostDocEventArgs
+        Friend Sub New(document As Document)
+            MyBase.New(document)
+        End Sub
+    End Class
+
     Public Class FamilyLoadedIntoDocumentEventArgs
-        Inherits RevitAPIPostEventArgs
-        Private vDocument As Document
+        Inherits RevitAPIPostDocEventArgs
         Private vFamily As Family
         Friend Sub New(document As Document, family As Family)
-            MyBase.New(RevitAPIEventStatus.Succeeded)
-            vDocument = document
+            MyBase.New(document)
             vFamily = family
         End Sub
-        Public ReadOnly Property Document As Document
-            Get
-                Return vDocument
-            End Get
-        End Property
         Public ReadOnly Property FamilyName As String
             Get
                 Return vFamily.Name

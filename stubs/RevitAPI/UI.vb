@@ -352,22 +352,10 @@ Namespace Autodesk.Revit.UI
 
     ' Dockable panes
     Public Class DockablePaneId
-        Private vGuid As Guid
+        Inherits GuidEnum
         Public Sub New(guid As Guid)
-            vGuid = guid
+            MyBase.New(guid)
         End Sub
-        Public ReadOnly Property Guid As Guid
-            Get
-                Return vGuid
-            End Get
-        End Property
-        Public Overrides Function Equals(obj As Object) As Boolean
-            Dim o = TryCast(obj, DockablePaneId)
-            Return o IsNot Nothing AndAlso o.vGuid = vGuid
-        End Function
-        Public Overrides Function GetHashCode() As Integer
-            Return vGuid.GetHashCode()
-        End Function
     End Class
 
     Public Class DockablePanes
