@@ -17,7 +17,7 @@ Module setupUpdater
             UpdaterRegistry.SetIsUpdaterOptional(updaterId, True)
 
             'add triggers
-            Dim filterMultiCategoryTag As ElementCategoryFilter = New ElementCategoryFilter(BuiltInCategory.OST_MultiCategoryTags)
+            Dim filterMultiCategoryTag As ElementCategoryFilter = New ElementCategoryFilter(BuiltInCategory.OST_KeynoteTags)
             ' Only additions trigger it; edits to existing tags don't.
             UpdaterRegistry.AddTrigger(updaterId, filterMultiCategoryTag, Element.GetChangeTypeElementAddition)
         Catch ex As Exception
