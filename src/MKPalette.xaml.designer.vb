@@ -269,6 +269,9 @@ Partial Public Class MKPalette
         Me.treeView_SpecDetail = New Global.Syncfusion.UI.Xaml.TreeView.SfTreeView()
         Me.treeView_SpecDetail.ChildPropertyName = "SubNodes"
         Me.treeView_SpecDetail.DisplayMemberPath = "Title"
+        ' The drag events are raised only while dragging is allowed; expansion follows the data's IsExpanded (.snap files).
+        Me.treeView_SpecDetail.AllowDragging = True
+        Me.treeView_SpecDetail.IsExpandedPropertyName = "IsExpanded"
         Me.treeView_SpecDetail.SetBinding(Global.Syncfusion.UI.Xaml.TreeView.SfTreeView.ItemsSourceProperty, "MkNodeInfo_SpecDetail")
         AddHandler Me.treeView_SpecDetail.ItemContextMenuOpening, AddressOf Me.treeView_SpecDetail_ItemContextMenuOpening
         AddHandler Me.treeView_SpecDetail.ItemDragStarted, AddressOf Me.treeView_SpecDetail_ItemDragStarted
@@ -295,6 +298,11 @@ Partial Public Class MKPalette
         Dim detailText As New Global.System.Windows.FrameworkElementFactory(GetType(Global.System.Windows.Controls.TextBlock))
         detailText.AddHandler(Global.System.Windows.UIElement.MouseDownEvent, New Global.System.Windows.Input.MouseButtonEventHandler(AddressOf Me.TextBlock_MouseDown))
         detailText.SetBinding(Global.System.Windows.Controls.TextBlock.TextProperty, New Global.System.Windows.Data.Binding("Title"))
+        ' The row's look follows its NodeStyle code (5: deleted, grey and struck through).
+        detailText.SetBinding(Global.System.Windows.Controls.TextBlock.ForegroundProperty, New Global.System.Windows.Data.Binding("NodeStyle") With {.Converter = New Global.Masterkey2026Revit.FontColorConverterSpecDetail()})
+        detailText.SetBinding(Global.System.Windows.Controls.TextBlock.TextDecorationsProperty, New Global.System.Windows.Data.Binding("NodeStyle") With {.Converter = New Global.Masterkey2026Revit.FontDecorationsConverterSpecDetail()})
+        detailText.SetBinding(Global.System.Windows.Controls.TextBlock.FontStyleProperty, New Global.System.Windows.Data.Binding("NodeStyle") With {.Converter = New Global.Masterkey2026Revit.FontStyleConverterSpecDetail()})
+        detailText.SetBinding(Global.System.Windows.Controls.TextBlock.FontWeightProperty, New Global.System.Windows.Data.Binding("NodeStyle") With {.Converter = New Global.Masterkey2026Revit.FontWeightConverterSpecDetail()})
         ' TextBlock_MouseDown reads the node's raw keynote from Tag; nodes without one give "" (no action).
         detailText.SetBinding(Global.System.Windows.FrameworkElement.TagProperty, New Global.System.Windows.Data.Binding("MkRawNodeData") With {.TargetNullValue = ""})
         Me.treeView_SpecDetail.ItemTemplate = New Global.System.Windows.DataTemplate() With {.VisualTree = detailText}

@@ -136,6 +136,8 @@ Namespace Syncfusion.UI.Xaml.TreeView
 
         Public ReadOnly Property Nodes As New TreeViewNodeCollection
         Public Property ItemContextMenu As ContextMenu
+        Public Property AllowDragging As Boolean
+        Public Property IsExpandedPropertyName As String
 
         Public Shadows Property ItemsSource As IEnumerable
             Get
