@@ -584,6 +584,8 @@ Public Class VM_Main
         ' Edit forms are filled from the node Title, which starts with the number.
         If nodes.Count > 0 AndAlso text IsNot Nothing AndAlso text.StartsWith(nodes(0).Number & " ", StringComparison.OrdinalIgnoreCase) Then text = text.Substring(nodes(0).Number.Length + 1)
         If text2 Is Nothing Then text2 = ""
+        ' A keynote the nodes already hold as it is: nothing to send, and the sync state stays.
+        If nodes.Count > 0 AndAlso nodes.All(Function(n) n.Number = number AndAlso n.Title = number & " " & Fmt(text) AndAlso n.LineTwoText = Fmt(text2) AndAlso n.IsSoftDeleted = softDelete) Then Return True
 
         Dim body = New With {.keynoteNumber = number, .keynoteText = text, .keynoteText2 = text2, .isSoftDeleted = softDelete, .isCustom = isCustom}
         If SendKeynote(False, "/mk3/keynotes/" & guid, body) Is Nothing Then Return False
