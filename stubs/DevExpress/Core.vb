@@ -1,22 +1,13 @@
 ' Stands in for DevExpress WPF Core (DevExpress.Xpf.Core): the tab control with its old/new
-' selection event, tab items, and the theme registry and theme-name calls the add-in makes.
+' selection event (declared only), tab items, and the theme registry and theme-name calls the
+' add-in makes.
 Imports System.Windows
 Imports System.Windows.Controls
-
-<Assembly: System.Windows.Markup.XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/core", "DevExpress.Xpf.Core")>
-<Assembly: System.Windows.Markup.XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/bars", "DevExpress.Xpf.Bars")>
-<Assembly: System.Windows.Markup.XmlnsDefinition("http://schemas.devexpress.com/winfx/2008/xaml/editors", "DevExpress.Xpf.Editors")>
 
 Namespace DevExpress.Xpf.Core
 
     Public Class TabControlSelectionChangedEventArgs
         Inherits EventArgs
-        Public Sub New(oldIndex As Integer, newIndex As Integer, oldItem As Object, newItem As Object)
-            OldSelectedIndex = oldIndex
-            NewSelectedIndex = newIndex
-            OldSelectedItem = oldItem
-            NewSelectedItem = newItem
-        End Sub
         Public ReadOnly Property OldSelectedIndex As Integer
         Public ReadOnly Property NewSelectedIndex As Integer
         Public ReadOnly Property OldSelectedItem As Object
@@ -29,18 +20,7 @@ Namespace DevExpress.Xpf.Core
     Public Class DXTabControl
         Inherits TabControl
 
-        Private vLastIndex As Integer = -1
-        Private vLastItem As Object
-
         Public Shadows Event SelectionChanged As TabControlSelectionChangedEventHandler
-
-        Protected Overrides Sub OnSelectionChanged(e As SelectionChangedEventArgs)
-            MyBase.OnSelectionChanged(e)
-            Dim args As New TabControlSelectionChangedEventArgs(vLastIndex, SelectedIndex, vLastItem, SelectedItem)
-            vLastIndex = SelectedIndex
-            vLastItem = SelectedItem
-            RaiseEvent SelectionChanged(Me, args)
-        End Sub
     End Class
 
     Public Class DXTabItem
@@ -53,33 +33,24 @@ Namespace DevExpress.Xpf.Core
 
         Public Sub New(name As String, fullName As String, category As String)
             Me.Name = name
-            Me.FullName = fullName
-            Me.Category = category
         End Sub
 
         Public ReadOnly Property Name As String
-        Public ReadOnly Property FullName As String
-        Public ReadOnly Property Category As String
         Public Property AssemblyName As String
 
         Public Shared Function FindTheme(name As String) As Theme
-            SyncLock vThemes
-                Return vThemes.FirstOrDefault(Function(t) t.Name = name)
-            End SyncLock
+            Return vThemes.FirstOrDefault(Function(t) t.Name = name)
         End Function
 
         Public Shared Sub RegisterTheme(theme As Theme)
-            SyncLock vThemes
-                vThemes.Add(theme)
-            End SyncLock
+            vThemes.Add(theme)
         End Sub
     End Class
 
     ''' <summary>Holds the theme name given to an element.</summary>
     Public NotInheritable Class ThemeManager
-        Public Shared ReadOnly ThemeNameProperty As DependencyProperty =
-            DependencyProperty.RegisterAttached("ThemeName", GetType(String), GetType(ThemeManager),
-                New FrameworkPropertyMetadata(Nothing, FrameworkPropertyMetadataOptions.Inherits))
+        Private Shared ReadOnly ThemeNameProperty As DependencyProperty =
+            DependencyProperty.RegisterAttached("ThemeName", GetType(String), GetType(ThemeManager))
 
         Public Shared Sub SetThemeName(element As DependencyObject, value As String)
             element.SetValue(ThemeNameProperty, value)

@@ -1,35 +1,15 @@
 ' Stands in for DevExpress MVVM interactivity (DevExpress.Mvvm.UI.Interactivity): behaviours and
-' the per-element behaviour collection whose Add attaches the behaviour to the element.
+' the per-element behaviour collection the add-in adds them to.
 Imports System.Collections.ObjectModel
 Imports System.Windows
 
 Namespace DevExpress.Mvvm.UI.Interactivity
 
     Public MustInherit Class Behavior
-        Public Property AssociatedObject As DependencyObject
-
-        Friend Sub Attach(obj As DependencyObject)
-            AssociatedObject = obj
-            OnAttached()
-        End Sub
-
-        Protected Overridable Sub OnAttached()
-        End Sub
     End Class
 
     Public Class BehaviorCollection
         Inherits Collection(Of Behavior)
-
-        Private ReadOnly vOwner As DependencyObject
-
-        Friend Sub New(owner As DependencyObject)
-            vOwner = owner
-        End Sub
-
-        Protected Overrides Sub InsertItem(index As Integer, item As Behavior)
-            MyBase.InsertItem(index, item)
-            item.Attach(vOwner)
-        End Sub
     End Class
 
     Public NotInheritable Class Interaction
@@ -39,7 +19,7 @@ Namespace DevExpress.Mvvm.UI.Interactivity
         Public Shared Function GetBehaviors(element As DependencyObject) As BehaviorCollection
             Dim behaviors = CType(element.GetValue(BehaviorsProperty), BehaviorCollection)
             If behaviors Is Nothing Then
-                behaviors = New BehaviorCollection(element)
+                behaviors = New BehaviorCollection()
                 element.SetValue(BehaviorsProperty, behaviors)
             End If
             Return behaviors
