@@ -3,7 +3,6 @@ Namespace Autodesk.Revit.Attributes
 
     Public Enum TransactionMode
         Manual = 1
-        [ReadOnly] = 2
     End Enum
 
     Public Enum RegenerationOption
@@ -14,18 +13,14 @@ Namespace Autodesk.Revit.Attributes
     Public Class TransactionAttribute
         Inherits Attribute
         Public Sub New(mode As TransactionMode)
-            Me.Mode = mode
         End Sub
-        Public ReadOnly Property Mode As TransactionMode
     End Class
 
     <AttributeUsage(AttributeTargets.Class)>
     Public Class RegenerationAttribute
         Inherits Attribute
         Public Sub New(regenerationOption As RegenerationOption)
-            Me.Option = regenerationOption
         End Sub
-        Public ReadOnly Property [Option] As RegenerationOption
     End Class
 
 End Namespace
