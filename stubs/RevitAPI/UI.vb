@@ -1,6 +1,6 @@
 ' Stands in for Revit's API (Autodesk.Revit.UI): the UI application, ribbon, dockable panes, command
 ' bindings, external events and commands, task dialogs. Nothing is drawn; events are raised by the
-' calls that cause them in Revit or by the few stand-in-only Raise/Execute members below.
+' few stand-in-only Raise members below.
 Imports Autodesk.Revit.ApplicationServices
 Imports Autodesk.Revit.DB
 Imports Autodesk.Revit.UI.Events
@@ -10,7 +10,6 @@ Namespace Autodesk.Revit.UI
     Public Enum Result
         Failed = -1
         Succeeded = 0
-        Cancelled = 1
     End Enum
 
     Public Interface IExternalApplication
@@ -37,10 +36,6 @@ Namespace Autodesk.Revit.UI
 
     Public Class ExternalCommandData
         Private vApplication As UIApplication
-        ''' Stand-in: Revit makes this when the user starts a command.
-        Public Sub New(application As UIApplication)
-            vApplication = application
-        End Sub
         Public ReadOnly Property Application As UIApplication
             Get
                 Return vApplication
@@ -189,52 +184,21 @@ Namespace Autodesk.Revit.UI
                 Return vApp
             End Get
         End Property
-        ''' The document most recently opened or activated; Nothing when none is open.
+        ''' The document most recently opened; Nothing when none is open.
         Public ReadOnly Property ActiveUIDocument As UIDocument
             Get
                 Return If(vApp.ActiveDocument Is Nothing, Nothing, New UIDocument(vApp.ActiveDocument, Me))
             End Get
         End Property
 
-        Public Function OpenAndActivateDocument(fileName As String) As UIDocument
-            Dim prev = ActiveView()
-            Dim doc = vApp.OpenDocumentFile(fileName)
-            Activate(doc, doc.ActiveView, prev)
-            Return ActiveUIDocument
-        End Function
-
-        Friend Function ActiveView() As View
-            Return If(vApp.ActiveDocument Is Nothing, Nothing, vApp.ActiveDocument.ActiveView)
-        End Function
-        Friend Sub Activate(doc As Document, view As View, previous As View)
-            vApp.ActiveDocument = doc
-            doc.SetActiveView(view)
-            RaiseUI("ViewActivated", New ViewActivatedEventArgs(doc, view, previous))
-        End Sub
-
-        ''' Stand-in only: the command last posted with PostCommand (Revit runs it after the API call).
-        Public Property LastPostedCommand As RevitCommandId
-
         Public Sub PostCommand(commandId As RevitCommandId)
-            LastPostedCommand = commandId
         End Sub
-
-        ''' Stand-in only: runs commandId on the active document as if the user started it: the add-in
-        ''' binding's CanExecute and BeforeExecuted handlers may stop it.
-        ''' Returns False when it was stopped.
-        Public Function ExecuteCommand(commandId As RevitCommandId) As Boolean
-            Dim b = vApp.CommandBindings.FirstOrDefault(Function(x) x.RevitCommandId.Equals(commandId))
-            Return b Is Nothing OrElse b.Run(vApp.ActiveDocument)
-        End Function
 
     End Class
 
     Public Class UIDocument
         Private vDocument As Document
         Private vApplication As UIApplication
-        Public Sub New(document As Document)
-            Me.New(document, If(UIApplication.Current IsNot Nothing AndAlso UIApplication.Current.Application Is document.Application, UIApplication.Current, New UIApplication(document.Application)))
-        End Sub
         Friend Sub New(document As Document, application As UIApplication)
             vDocument = document
             vApplication = application
@@ -249,28 +213,15 @@ Namespace Autodesk.Revit.UI
                 Return vApplication
             End Get
         End Property
-        ''' Setting it activates this document and view and raises ViewActivated.
-        Public Property ActiveView As View
-            Get
-                Return vDocument.ActiveView
-            End Get
-            Set(value As View)
-                If value.Document IsNot vDocument Then Throw New ArgumentException("The view is not in this document.")
-                vApplication.Activate(vDocument, value, vApplication.ActiveView())
-            End Set
-        End Property
     End Class
 
     Public Enum ExternalEventRequest
         Accepted = 0
-        Pending = 1
         Denied = 2
-        TimedOut = 3
     End Enum
 
     ''' Raise runs the handler at once with the session's UIApplication (Revit runs it when idle).
     Public Class ExternalEvent
-        Implements IDisposable
         Private vHandler As IExternalEventHandler
         Private Sub New(handler As IExternalEventHandler)
             vHandler = handler
@@ -288,8 +239,6 @@ Namespace Autodesk.Revit.UI
             vHandler.Execute(ui)
             Return ExternalEventRequest.Accepted
         End Function
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
     Public Enum PostableCommand
@@ -313,11 +262,6 @@ Namespace Autodesk.Revit.UI
         Public Shared Function LookupPostableCommandId(postableCommand As PostableCommand) As RevitCommandId
             Return New RevitCommandId(vPostable(postableCommand))
         End Function
-        Public ReadOnly Property Name As String
-            Get
-                Return vName
-            End Get
-        End Property
         Public Overrides Function Equals(obj As Object) As Boolean
             Dim o = TryCast(obj, RevitCommandId)
             Return o IsNot Nothing AndAlso o.vName = vName
@@ -337,17 +281,7 @@ Namespace Autodesk.Revit.UI
                 Return vId
             End Get
         End Property
-        Public Event CanExecute As EventHandler(Of CanExecuteEventArgs)
         Public Event BeforeExecuted As EventHandler(Of BeforeExecutedEventArgs)
-
-        Friend Function Run(doc As Document) As Boolean
-            Dim can As New CanExecuteEventArgs(doc, vId)
-            RaiseEvent CanExecute(Me, can)
-            If Not can.CanExecute Then Return False
-            Dim before As New BeforeExecutedEventArgs(doc, vId)
-            RaiseEvent BeforeExecuted(Me, before)
-            Return Not before.Cancel
-        End Function
     End Class
 
     ' Dockable panes
@@ -361,17 +295,11 @@ Namespace Autodesk.Revit.UI
     Public Class DockablePanes
         Public Class BuiltInDockablePanes
             Public Shared ReadOnly Property ProjectBrowser As New DockablePaneId(New Guid("b8b6a3e1-4e2c-4c1f-9b0a-6f2d8e5c7a01"))
-            Public Shared ReadOnly Property PropertiesPalette As New DockablePaneId(New Guid("b8b6a3e1-4e2c-4c1f-9b0a-6f2d8e5c7a02"))
         End Class
     End Class
 
     Public Enum DockPosition
-        Top = 59422
-        Left = 59420
-        Right = 59421
-        Bottom = 59423
         Floating = 0
-        Tabbed = 1
     End Enum
 
     Public Class DockablePaneState
@@ -399,10 +327,8 @@ Namespace Autodesk.Revit.UI
     Public Class DockablePane
         Private vId As DockablePaneId
         Private vShown As Boolean
-        Friend ReadOnly Data As DockablePaneProviderData
         Friend Sub New(id As DockablePaneId, title As String, data As DockablePaneProviderData)
             vId = id
-            Me.Data = data
             vShown = data.VisibleByDefault
         End Sub
         Public ReadOnly Property Id As DockablePaneId
@@ -423,7 +349,6 @@ Namespace Autodesk.Revit.UI
 
     ' Theme
     Public Enum UITheme
-        Dark = 0
         Light = 1
     End Enum
 
@@ -431,71 +356,45 @@ Namespace Autodesk.Revit.UI
         Private Shared vTheme As UITheme = UITheme.Light
         Private Sub New()
         End Sub
-        ''' Setting a new theme raises ThemeChanged in the session.
-        Public Shared Property CurrentTheme As UITheme
+        Public Shared ReadOnly Property CurrentTheme As UITheme
             Get
                 Return vTheme
             End Get
-            Set(value As UITheme)
-                If value = vTheme Then Return
-                vTheme = value
-                If UIApplication.Current IsNot Nothing Then UIApplication.Current.RaiseUI("ThemeChanged", New ThemeChangedEventArgs())
-            End Set
         End Property
     End Class
 
     ' Ribbon
     Public Enum ContextualHelpType
-        None = 0
-        ContextId = 1
-        ChmFile = 2
         Url = 3
-        Help = 4
     End Enum
 
     Public Class ContextualHelp
         Public Sub New(helpType As ContextualHelpType, helpPath As String)
-            Me.HelpType = helpType
-            Me.HelpPath = helpPath
         End Sub
-        Friend ReadOnly HelpType As ContextualHelpType
-        Friend ReadOnly HelpPath As String
     End Class
 
     Public Class RibbonItemData
         Protected Sub New(name As String, text As String)
             Me.Name = name
-            Me.Text = text
         End Sub
         Public ReadOnly Property Name As String
-        Public Property Text As String
-        Public Property ToolTip As String = ""
-        Public Property LongDescription As String = ""
     End Class
 
     Public Class PushButtonData
         Inherits RibbonItemData
         Public Sub New(name As String, text As String, assemblyName As String, className As String)
             MyBase.New(name, text)
-            Me.AssemblyName = assemblyName
-            Me.ClassName = className
         End Sub
-        Public Property AssemblyName As String
-        Public Property ClassName As String
     End Class
 
     Public Class RibbonItem
-        Private vHelp As ContextualHelp
         Friend Sub New(data As RibbonItemData)
             Name = data.Name
-            ToolTip = data.ToolTip
-            LongDescription = data.LongDescription
         End Sub
         Public ReadOnly Property Name As String
         Public Property ToolTip As String
         Public Property LongDescription As String
         Public Sub SetContextualHelp(contextualHelp As ContextualHelp)
-            vHelp = contextualHelp
         End Sub
     End Class
 
@@ -550,7 +449,6 @@ Namespace Autodesk.Revit.UI
         No = 4
         Cancel = 8
         Retry = 16
-        Close = 32
     End Enum
 
     Public Enum TaskDialogResult
@@ -561,22 +459,14 @@ Namespace Autodesk.Revit.UI
         Yes = 6
         No = 7
         Close = 8
-        CommandLink1 = 1001
-        CommandLink2 = 1002
-        CommandLink3 = 1003
-        CommandLink4 = 1004
     End Enum
 
     Public Enum TaskDialogIcon
-        TaskDialogIconNone = 0
         TaskDialogIconWarning = 1
-        TaskDialogIconError = 2
-        TaskDialogIconInformation = 3
-        TaskDialogIconShield = 4
     End Enum
 
     ''' Answers without a person: Show returns AutoAnswer when set, else the default button, else the
-    ''' first of its buttons (Ok, Yes, No, Cancel, Retry, Close), else Close. LastShown keeps the dialog.
+    ''' first of its buttons (Ok, Yes, No, Cancel, Retry), else Close. LastShown keeps the dialog.
     Public Class TaskDialog
         ''' Stand-in only: the answer every dialog gets while set (Nothing: the default button).
         Public Shared Property AutoAnswer As TaskDialogResult?
@@ -584,18 +474,12 @@ Namespace Autodesk.Revit.UI
         Public Shared Property LastShown As TaskDialog
 
         Public Sub New(title As String)
-            Me.Title = title
         End Sub
-        Public Property Title As String
         Public Property TitleAutoPrefix As Boolean = True
         Public Property Id As String = ""
         Public Property MainIcon As TaskDialogIcon
         Public Property MainInstruction As String = ""
         Public Property MainContent As String = ""
-        Public Property FooterText As String = ""
-        Public Property ExpandedContent As String = ""
-        Public Property VerificationText As String = ""
-        Public Property AllowCancellation As Boolean = True
         Public Property CommonButtons As TaskDialogCommonButtons
         Public Property DefaultButton As TaskDialogResult
 
