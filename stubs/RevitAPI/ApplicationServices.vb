@@ -70,15 +70,6 @@ Namespace Autodesk.Revit.ApplicationServices
             RaiseEvent ApplicationInitialized(Me, New ApplicationInitializedEventArgs())
         End Sub
 
-        Friend Function CloseDocument(doc As Document) As Boolean
-            Dim pre As New DocumentClosingEventArgs(doc)
-            RaiseEvent DocumentClosing(Me, pre)
-            If pre.IsCancelled() Then Return False
-            OpenDocuments.Remove(doc)
-            If ActiveDocument Is doc Then ActiveDocument = OpenDocuments.LastOrDefault()
-            Return True
-        End Function
-
         Friend Sub OnFamilyLoaded(doc As Document, family As Family)
             RaiseEvent FamilyLoadedIntoDocument(Me, New FamilyLoadedIntoDocumentEventArgs(doc, family))
         End Sub

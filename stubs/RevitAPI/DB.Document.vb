@@ -6,7 +6,6 @@ Namespace Autodesk.Revit.DB
     Public Class Document
         Private vApplication As Application
         Private vPathName As String
-        Private vTitle As String
         Private vIsFamily As Boolean
         Private vIsWorkshared As Boolean
         Private vNextId As Long = 100000
@@ -15,7 +14,6 @@ Namespace Autodesk.Revit.DB
         Private ReadOnly vOwners As New Dictionary(Of ElementId, String)
         Private ReadOnly vUpdates As New Dictionary(Of ElementId, ModelUpdatesStatus)
         Private vProjectInfo As ProjectInfo
-        Private vActiveView As View
         Friend KeynoteTableElement As KeynoteTable
         Friend OpenTransaction As Transaction
         Friend InUpdaters As Boolean
@@ -23,11 +21,9 @@ Namespace Autodesk.Revit.DB
         Friend Sub New(application As Application, pathName As String, isFamily As Boolean)
             vApplication = application
             vPathName = pathName
-            vTitle = If(pathName = "", If(isFamily, "Family1", "Project1"), IO.Path.GetFileNameWithoutExtension(pathName.Replace("\", "/")))
             vIsFamily = isFamily
             If Not isFamily Then vProjectInfo = New ProjectInfo(Me)
             KeynoteTableElement = New KeynoteTable(Me)
-            vActiveView = New View(Me, "Level 1")
         End Sub
 
         Public ReadOnly Property Application As Application
@@ -38,11 +34,6 @@ Namespace Autodesk.Revit.DB
         Public ReadOnly Property PathName As String
             Get
                 Return vPathName
-            End Get
-        End Property
-        Public ReadOnly Property Title As String
-            Get
-                Return vTitle
             End Get
         End Property
         Public ReadOnly Property IsFamilyDocument As Boolean
@@ -66,15 +57,6 @@ Namespace Autodesk.Revit.DB
                 Return vProjectInfo
             End Get
         End Property
-        Public ReadOnly Property ActiveView As View
-            Get
-                Return vActiveView
-            End Get
-        End Property
-
-        Friend Sub SetActiveView(view As View)
-            vActiveView = view
-        End Sub
 
         Public Function GetElement(id As ElementId) As Element
             Dim e As Element = Nothing
@@ -122,13 +104,6 @@ Namespace Autodesk.Revit.DB
             Return True
         End Function
 
-        Public Function Close() As Boolean
-            Return Close(False)
-        End Function
-        Public Function Close(saveModified As Boolean) As Boolean
-            Return vApplication.CloseDocument(Me)
-        End Function
-
         ' Worksharing: each element has an owner ("" = not owned) and a status against central.
         Public Sub EnableWorksharing(worksetNameGridLevel As String, worksetName As String)
             vIsWorkshared = True
@@ -137,10 +112,6 @@ Namespace Autodesk.Revit.DB
         ''' Stand-in only: sets the user who has element id checked out ("" for nobody).
         Public Sub SetElementOwner(id As ElementId, owner As String)
             vOwners(id) = If(owner, "")
-        End Sub
-        ''' Stand-in only: sets how element id stands against the central model.
-        Public Sub SetModelUpdatesStatus(id As ElementId, status As ModelUpdatesStatus)
-            vUpdates(id) = status
         End Sub
 
         Friend Function GetOwner(id As ElementId) As String
@@ -159,17 +130,14 @@ Namespace Autodesk.Revit.DB
             If vIsWorkshared AndAlso GetOwner(id) = "" Then vOwners(id) = vApplication.Username
         End Sub
 
-        Friend Function Relinquish(options As RelinquishOptions) As ICollection(Of ElementId)
-            Dim ids As New List(Of ElementId)
-            If options Is Nothing OrElse Not options.CheckedOutElements Then Return ids
+        Friend Sub Relinquish(options As RelinquishOptions)
+            If options Is Nothing OrElse Not options.CheckedOutElements Then Return
             For Each kv In vOwners.ToList()
                 If kv.Value = vApplication.Username Then
                     vOwners(kv.Key) = ""
-                    ids.Add(kv.Key)
                 End If
             Next
-            Return ids
-        End Function
+        End Sub
 
         Public Sub ReloadLatest(reloadOptions As ReloadLatestOptions)
             If Not vIsWorkshared Then Throw New InvalidOperationException("The document is not workshared.")
@@ -180,7 +148,6 @@ Namespace Autodesk.Revit.DB
             If Not vIsWorkshared Then Throw New InvalidOperationException("The document is not workshared.")
             If OpenTransaction IsNot Nothing Then Throw New InvalidOperationException("A transaction is open in the document.")
             vUpdates.Clear()
-            If syncOptions IsNot Nothing Then Relinquish(syncOptions.GetRelinquishOptions())
             vApplication.OnSynchronized(Me)
         End Sub
     End Class
@@ -190,43 +157,20 @@ Namespace Autodesk.Revit.DB
         Started = 1
         RolledBack = 2
         Committed = 3
-        Pending = 4
-        [Error] = 5
     End Enum
 
     ''' One open transaction per document. Commit runs the registered updaters whose triggers match
     ''' the elements added or changed in it; RollBack undoes those changes.
     Public Class Transaction
-        Implements IDisposable
         Private vDocument As Document
-        Private vName As String
         Private vStatus As TransactionStatus = TransactionStatus.Uninitialized
         Friend ReadOnly Added As New List(Of ElementId)
         Friend ReadOnly Modified As New Dictionary(Of ElementId, HashSet(Of ElementId))
         Friend ReadOnly Undo As New List(Of Action)
 
-        Public Sub New(document As Document)
-            Me.New(document, "")
-        End Sub
         Public Sub New(document As Document, name As String)
             vDocument = document
-            vName = name
         End Sub
-        Public Function GetName() As String
-            Return vName
-        End Function
-        Public Sub SetName(name As String)
-            vName = name
-        End Sub
-        Public Function GetStatus() As TransactionStatus
-            Return vStatus
-        End Function
-        Public Function HasStarted() As Boolean
-            Return vStatus = TransactionStatus.Started
-        End Function
-        Public Function HasEnded() As Boolean
-            Return vStatus = TransactionStatus.Committed OrElse vStatus = TransactionStatus.RolledBack
-        End Function
 
         Public Function Start() As TransactionStatus
             If vStatus <> TransactionStatus.Uninitialized Then Throw New InvalidOperationException("The transaction has already been started.")
@@ -234,10 +178,6 @@ Namespace Autodesk.Revit.DB
             vDocument.OpenTransaction = Me
             vStatus = TransactionStatus.Started
             Return vStatus
-        End Function
-        Public Function Start(name As String) As TransactionStatus
-            vName = name
-            Return Start()
         End Function
 
         Public Function Commit() As TransactionStatus
@@ -260,10 +200,6 @@ Namespace Autodesk.Revit.DB
             vStatus = TransactionStatus.RolledBack
             Return vStatus
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            If vStatus = TransactionStatus.Started Then RollBack()
-        End Sub
     End Class
 
     Public Enum CheckoutStatus
@@ -274,18 +210,12 @@ Namespace Autodesk.Revit.DB
 
     Public Enum ModelUpdatesStatus
         CurrentWithCentral = 0
-        NotYetInCentral = 1
         UpdatedInCentral = 2
-        DeletedInCentral = 3
     End Enum
 
     Public NotInheritable Class WorksharingUtils
         Private Sub New()
         End Sub
-        Public Shared Function GetCheckoutStatus(document As Document, elementId As ElementId) As CheckoutStatus
-            Dim owner As String = ""
-            Return GetCheckoutStatus(document, elementId, owner)
-        End Function
         Public Shared Function GetCheckoutStatus(document As Document, elementId As ElementId, ByRef owner As String) As CheckoutStatus
             owner = document.GetOwner(elementId)
             If owner = "" Then Return CheckoutStatus.NotOwned
@@ -297,20 +227,12 @@ Namespace Autodesk.Revit.DB
         End Function
         Public Shared Function RelinquishOwnership(document As Document, generalCategories As RelinquishOptions, options As TransactWithCentralOptions) As RelinquishedItems
             If Not document.IsWorkshared Then Throw New InvalidOperationException("The document is not workshared.")
-            Return New RelinquishedItems(document.Relinquish(generalCategories))
+            document.Relinquish(generalCategories)
+            Return New RelinquishedItems()
         End Function
     End Class
 
     Public Class RelinquishedItems
-        Private vIds As ICollection(Of ElementId)
-        Friend Sub New(ids As ICollection(Of ElementId))
-            vIds = ids
-        End Sub
-        Public ReadOnly Property RelinquishedElements As ICollection(Of ElementId)
-            Get
-                Return vIds
-            End Get
-        End Property
     End Class
 
     Public Class RelinquishOptions
@@ -335,17 +257,6 @@ Namespace Autodesk.Revit.DB
     End Class
 
     Public Class SynchronizeWithCentralOptions
-        Private vRelinquish As RelinquishOptions = New RelinquishOptions(False)
-        Public Property Comment As String = ""
-        Public Property Compact As Boolean
-        Public Property SaveLocalBefore As Boolean = True
-        Public Property SaveLocalAfter As Boolean = True
-        Public Sub SetRelinquishOptions(options As RelinquishOptions)
-            vRelinquish = options
-        End Sub
-        Public Function GetRelinquishOptions() As RelinquishOptions
-            Return vRelinquish
-        End Function
     End Class
 
 End Namespace
