@@ -53,13 +53,11 @@ Namespace Autodesk.Revit.ApplicationServices
             Return Add(New Document(Me, "", True))
         End Function
 
-        ''' Raises DocumentOpening (which may cancel) and DocumentOpened; an open path returns its document.
+        ''' Raises DocumentOpening and DocumentOpened; an open path returns its document.
         Public Function OpenDocumentFile(modelPathName As String) As Document
             Dim open = OpenDocuments.FirstOrDefault(Function(d) d.PathName = modelPathName)
             If open IsNot Nothing Then Return open
-            Dim pre As New DocumentOpeningEventArgs(modelPathName)
-            RaiseEvent DocumentOpening(Me, pre)
-            If pre.IsCancelled() Then Throw New OperationCanceledException("Opening was cancelled.")
+            RaiseEvent DocumentOpening(Me, New DocumentOpeningEventArgs())
             Dim doc = Add(New Document(Me, modelPathName, modelPathName.EndsWith(".rfa", StringComparison.OrdinalIgnoreCase)))
             RaiseEvent DocumentOpened(Me, New DocumentOpenedEventArgs(doc))
             Return doc
