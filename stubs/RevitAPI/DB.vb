@@ -9,38 +9,24 @@ Namespace Autodesk.Revit.DB
         OST_Walls = -2000011
         OST_Windows = -2000014
         OST_Doors = -2000023
-        OST_Floors = -2000032
-        OST_Roofs = -2000035
-        OST_Ceilings = -2000038
-        OST_Furniture = -2000080
-        OST_GenericModel = -2000151
         OST_Views = -2000279
         OST_Materials = -2000700
         OST_ProjectInformation = -2003101
         OST_KeynoteTags = -2005008
-        OST_MaterialTags = -2008141
-        OST_MultiCategoryTags = -2008144
     End Enum
 
     Public Enum BuiltInParameter
-        INVALID = -1
         KEYNOTE_PARAM = -1002500
         KEY_VALUE = -1002501
-        KEYNOTE_TEXT = -1002502
     End Enum
 
     Public Enum StorageType
-        None = 0
-        [Integer] = 1
-        [Double] = 2
         [String] = 3
         ElementId = 4
     End Enum
 
     Public Enum ExternalDBApplicationResult
         Failed = -1
-        Succeeded = 0
-        Cancelled = 1
     End Enum
 
     ''' Base of Revit's Guid-valued enumerations.
@@ -49,11 +35,6 @@ Namespace Autodesk.Revit.DB
         Public Sub New(guid As Guid)
             vGuid = guid
         End Sub
-        Public ReadOnly Property Guid As Guid
-            Get
-                Return vGuid
-            End Get
-        End Property
         Public Overrides Function Equals(obj As Object) As Boolean
             Dim o = TryCast(obj, GuidEnum)
             Return o IsNot Nothing AndAlso o.GetType() Is Me.GetType() AndAlso o.vGuid = vGuid
@@ -68,12 +49,6 @@ Namespace Autodesk.Revit.DB
         Private vValue As Long
         Public Sub New(id As Long)
             vValue = id
-        End Sub
-        Public Sub New(id As Integer)
-            vValue = id
-        End Sub
-        Public Sub New(category As BuiltInCategory)
-            vValue = category
         End Sub
         Public Sub New(parameterId As BuiltInParameter)
             vValue = parameterId
@@ -92,9 +67,6 @@ Namespace Autodesk.Revit.DB
         End Function
         Public Overrides Function GetHashCode() As Integer
             Return vValue.GetHashCode()
-        End Function
-        Public Overrides Function ToString() As String
-            Return vValue.ToString()
         End Function
         Public Shared Operator =(a As ElementId, b As ElementId) As Boolean
             If a Is Nothing OrElse b Is Nothing Then Return a Is b
@@ -123,11 +95,6 @@ Namespace Autodesk.Revit.DB
         Public ReadOnly Property Name As String
             Get
                 Return vName
-            End Get
-        End Property
-        Public ReadOnly Property Id As ElementId
-            Get
-                Return New ElementId(vBic)
             End Get
         End Property
         Public ReadOnly Property BuiltInCategory As BuiltInCategory
@@ -168,11 +135,6 @@ Namespace Autodesk.Revit.DB
                 Return vDefinition
             End Get
         End Property
-        Public ReadOnly Property Id As ElementId
-            Get
-                Return vId
-            End Get
-        End Property
         Public ReadOnly Property StorageType As StorageType
             Get
                 If TypeOf vValue Is ElementId Then Return StorageType.ElementId
@@ -186,9 +148,6 @@ Namespace Autodesk.Revit.DB
             Return If(TryCast(vValue, ElementId), ElementId.InvalidElementId)
         End Function
         Public Function [Set](value As String) As Boolean
-            Return SetValue(value)
-        End Function
-        Public Function [Set](value As ElementId) As Boolean
             Return SetValue(value)
         End Function
         Private Function SetValue(value As Object) As Boolean
@@ -230,15 +189,10 @@ Namespace Autodesk.Revit.DB
                 Return vId
             End Get
         End Property
-        Public Overridable Property Name As String
+        Public Overridable ReadOnly Property Name As String
             Get
                 Return vName
             End Get
-            Set(value As String)
-                Dim old = vName
-                vName = value
-                vDocument.RecordChange(Me, Nothing, Sub() vName = old)
-            End Set
         End Property
         Public ReadOnly Property Category As Category
             Get
@@ -263,12 +217,6 @@ Namespace Autodesk.Revit.DB
             Return vParameters.FirstOrDefault(Function(p) p.Definition.Name = name)
         End Function
 
-        ''' Stand-in only: gives this element a parameter (Revit's come from categories and bindings).
-        Public Function AddParameter(name As String, Optional value As Object = Nothing, Optional isReadOnly As Boolean = False) As Parameter
-            Dim p As New Parameter(Me, name, New ElementId(-3000000L - vParameters.Count), value, isReadOnly)
-            vParameters.Add(p)
-            Return p
-        End Function
         Friend Sub AddBuiltInParameter(name As String, id As BuiltInParameter, value As Object)
             vParameters.Add(New Parameter(Me, name, New ElementId(id), value, False))
         End Sub
@@ -302,17 +250,11 @@ Namespace Autodesk.Revit.DB
         End Function
 
         ' Change types for updater triggers.
-        Public Shared Function GetChangeTypeAny() As ChangeType
-            Return New ChangeType(ChangeType.Kind.Any, Nothing)
-        End Function
         Public Shared Function GetChangeTypeElementAddition() As ChangeType
             Return New ChangeType(ChangeType.Kind.Addition, Nothing)
         End Function
         Public Shared Function GetChangeTypeParameter(parameterId As ElementId) As ChangeType
             Return New ChangeType(ChangeType.Kind.Parameter, parameterId)
-        End Function
-        Public Shared Function GetChangeTypeParameter(parameter As Parameter) As ChangeType
-            Return New ChangeType(ChangeType.Kind.Parameter, parameter.Id)
         End Function
     End Class
 
@@ -323,11 +265,6 @@ Namespace Autodesk.Revit.DB
             MyBase.New(document, name, category)
             AddBuiltInParameter("Keynote", BuiltInParameter.KEYNOTE_PARAM, Nothing)
         End Sub
-        Public Overridable ReadOnly Property FamilyName As String
-            Get
-                Return If(Category Is Nothing, "", Category.Name)
-            End Get
-        End Property
     End Class
 
     Public Class Family
@@ -354,7 +291,7 @@ Namespace Autodesk.Revit.DB
             vFamily = family
             family.AddSymbol(Id)
         End Sub
-        Public Overrides ReadOnly Property FamilyName As String
+        Public ReadOnly Property FamilyName As String
             Get
                 Return vFamily.Name
             End Get
@@ -411,11 +348,6 @@ Namespace Autodesk.Revit.DB
         Friend Sub New(document As Document, name As String)
             MyBase.New(document, name, BuiltInCategory.OST_Views)
         End Sub
-        Public ReadOnly Property Title As String
-            Get
-                Return Name
-            End Get
-        End Property
     End Class
 
 End Namespace
