@@ -11,46 +11,32 @@ Namespace Autodesk.Revit.DB
 
     Public Class ElementIsElementTypeFilter
         Inherits ElementFilter
-        Private vInverted As Boolean
         Public Sub New()
         End Sub
-        Public Sub New(inverted As Boolean)
-            vInverted = inverted
-        End Sub
         Public Overrides Function PassesFilter(element As Element) As Boolean
-            Return (TypeOf element Is ElementType) <> vInverted
+            Return TypeOf element Is ElementType
         End Function
     End Class
 
     Public Class ElementCategoryFilter
         Inherits ElementFilter
         Private vCategory As BuiltInCategory
-        Private vInverted As Boolean
         Public Sub New(category As BuiltInCategory)
             vCategory = category
         End Sub
-        Public Sub New(category As BuiltInCategory, inverted As Boolean)
-            vCategory = category
-            vInverted = inverted
-        End Sub
         Public Overrides Function PassesFilter(element As Element) As Boolean
-            Return (element.Category IsNot Nothing AndAlso element.Category.BuiltInCategory = vCategory) <> vInverted
+            Return element.Category IsNot Nothing AndAlso element.Category.BuiltInCategory = vCategory
         End Function
     End Class
 
     Public Class ElementClassFilter
         Inherits ElementFilter
         Private vType As Type
-        Private vInverted As Boolean
         Public Sub New(type As Type)
             vType = type
         End Sub
-        Public Sub New(type As Type, inverted As Boolean)
-            vType = type
-            vInverted = inverted
-        End Sub
         Public Overrides Function PassesFilter(element As Element) As Boolean
-            Return vType.IsInstanceOfType(element) <> vInverted
+            Return vType.IsInstanceOfType(element)
         End Function
     End Class
 
@@ -59,9 +45,6 @@ Namespace Autodesk.Revit.DB
         Private vFilters As List(Of ElementFilter)
         Public Sub New(filter1 As ElementFilter, filter2 As ElementFilter)
             vFilters = New List(Of ElementFilter) From {filter1, filter2}
-        End Sub
-        Public Sub New(filters As IList(Of ElementFilter))
-            vFilters = filters.ToList()
         End Sub
         Public Overrides Function PassesFilter(element As Element) As Boolean
             Return vFilters.Any(Function(f) f.PassesFilter(element))
