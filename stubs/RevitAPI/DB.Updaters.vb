@@ -2,28 +2,15 @@
 Namespace Autodesk.Revit.DB
 
     Public Class AddInId
-        Private vGuid As Guid
         Public Sub New(val As Guid)
-            vGuid = val
         End Sub
-        Public Function GetGUID() As Guid
-            Return vGuid
-        End Function
     End Class
 
     Public Class UpdaterId
-        Private vAddIn As AddInId
         Private vGuid As Guid
         Public Sub New(addInId As AddInId, updaterGuid As Guid)
-            vAddIn = addInId
             vGuid = updaterGuid
         End Sub
-        Public Function GetAddInId() As AddInId
-            Return vAddIn
-        End Function
-        Public Function GetGUID() As Guid
-            Return vGuid
-        End Function
         Public Overrides Function Equals(obj As Object) As Boolean
             Dim o = TryCast(obj, UpdaterId)
             Return o IsNot Nothing AndAlso o.vGuid = vGuid
@@ -34,14 +21,11 @@ Namespace Autodesk.Revit.DB
     End Class
 
     Public Enum ChangePriority
-        Views = 0
         Annotations = 2
-        FreeStandingComponents = 4
     End Enum
 
     Public Class ChangeType
         Friend Enum Kind
-            Any
             Addition
             Parameter
         End Enum
@@ -51,13 +35,6 @@ Namespace Autodesk.Revit.DB
             Me.What = what
             Me.ParameterId = parameterId
         End Sub
-        Public Overrides Function Equals(obj As Object) As Boolean
-            Dim o = TryCast(obj, ChangeType)
-            Return o IsNot Nothing AndAlso o.What = What AndAlso o.ParameterId = ParameterId
-        End Function
-        Public Overrides Function GetHashCode() As Integer
-            Return What.GetHashCode()
-        End Function
     End Class
 
     Public Interface IUpdater
@@ -89,9 +66,6 @@ Namespace Autodesk.Revit.DB
         Public Function GetModifiedElementIds() As ICollection(Of ElementId)
             Return Modified.ToList()
         End Function
-        Public Function IsChangeTriggered(id As ElementId, changeType As ChangeType) As Boolean
-            Return Triggered.Any(Function(t) t.Item1 = id AndAlso t.Item2.Equals(changeType))
-        End Function
     End Class
 
     Public Class UpdaterInfo
@@ -111,7 +85,6 @@ Namespace Autodesk.Revit.DB
     Public NotInheritable Class UpdaterRegistry
         Private Class Registration
             Public Updater As IUpdater
-            Public IsOptional As Boolean
             Public ReadOnly Triggers As New List(Of Tuple(Of ElementFilter, ChangeType))
         End Class
         Private Shared ReadOnly vRegs As New List(Of Registration)
@@ -130,7 +103,7 @@ Namespace Autodesk.Revit.DB
 
         Public Shared Sub RegisterUpdater(updater As IUpdater, isOptional As Boolean)
             If Find(updater.GetUpdaterId()) IsNot Nothing Then Throw New ArgumentException("An updater with this id is already registered.")
-            vRegs.Add(New Registration With {.Updater = updater, .IsOptional = isOptional})
+            vRegs.Add(New Registration With {.Updater = updater})
         End Sub
         Public Shared Function IsUpdaterRegistered(id As UpdaterId) As Boolean
             Return Find(id) IsNot Nothing
@@ -139,7 +112,7 @@ Namespace Autodesk.Revit.DB
             Return vRegs.Select(Function(r) New UpdaterInfo(r.Updater)).ToList()
         End Function
         Public Shared Sub SetIsUpdaterOptional(id As UpdaterId, isOptional As Boolean)
-            Registered(id).IsOptional = isOptional
+            Registered(id)
         End Sub
         Public Shared Sub AddTrigger(id As UpdaterId, filter As ElementFilter, change As ChangeType)
             Registered(id).Triggers.Add(Tuple.Create(filter, change))
@@ -157,10 +130,10 @@ Namespace Autodesk.Revit.DB
                                 For Each id In t.Added
                                     If filter.PassesFilter(document, id) Then data.Add(data.Added, id, change)
                                 Next
-                            Case ChangeType.Kind.Any, ChangeType.Kind.Parameter
+                            Case ChangeType.Kind.Parameter
                                 For Each kv In t.Modified
                                     If t.Added.Contains(kv.Key) Then Continue For
-                                    If change.What = ChangeType.Kind.Parameter AndAlso Not kv.Value.Contains(change.ParameterId) Then Continue For
+                                    If Not kv.Value.Contains(change.ParameterId) Then Continue For
                                     If filter.PassesFilter(document, kv.Key) Then data.Add(data.Modified, kv.Key, change)
                                 Next
                         End Select
