@@ -4,8 +4,6 @@ Namespace Autodesk.Revit.DB.ExtensibleStorage
 
     Public Enum AccessLevel
         [Public] = 1
-        Vendor = 2
-        Application = 3
     End Enum
 
     Public Class Field
@@ -41,12 +39,9 @@ Namespace Autodesk.Revit.DB.ExtensibleStorage
             Me.Name = name
             Me.ValueType = valueType
         End Sub
-        Public Function SetDocumentation(documentation As String) As FieldBuilder
-            Return Me
-        End Function
     End Class
 
-    ' Access levels, vendor and documentation are taken and not enforced.
+    ' Access levels are taken and not enforced.
     Public Class SchemaBuilder
         Private vGuid As Guid
         Private ReadOnly vFields As New List(Of FieldBuilder)
@@ -57,12 +52,6 @@ Namespace Autodesk.Revit.DB.ExtensibleStorage
         End Sub
         Public Function SetSchemaName(schemaName As String) As SchemaBuilder
             Name = schemaName
-            Return Me
-        End Function
-        Public Function SetVendorId(vendorId As String) As SchemaBuilder
-            Return Me
-        End Function
-        Public Function SetDocumentation(documentation As String) As SchemaBuilder
             Return Me
         End Function
         Public Function SetReadAccessLevel(readAccessLevel As AccessLevel) As SchemaBuilder
@@ -79,19 +68,17 @@ Namespace Autodesk.Revit.DB.ExtensibleStorage
         End Function
         Public Function Finish() As Schema
             If Name = "" Then Throw New InvalidOperationException("The schema has no name.")
-            Return Schema.Register(New Schema(vGuid, Me, vFields))
+            Return Schema.Register(New Schema(vGuid, vFields))
         End Function
     End Class
 
     Public Class Schema
         Private Shared ReadOnly vAll As New Dictionary(Of Guid, Schema)
         Private vGuid As Guid
-        Private vName As String
         Private ReadOnly vFields As New List(Of Field)
 
-        Friend Sub New(guid As Guid, b As SchemaBuilder, fields As List(Of FieldBuilder))
+        Friend Sub New(guid As Guid, fields As List(Of FieldBuilder))
             vGuid = guid
-            vName = b.Name
             For Each f In fields
                 vFields.Add(New Field(Me, f))
             Next
@@ -116,11 +103,6 @@ Namespace Autodesk.Revit.DB.ExtensibleStorage
         Public ReadOnly Property GUID As Guid
             Get
                 Return vGuid
-            End Get
-        End Property
-        Public ReadOnly Property SchemaName As String
-            Get
-                Return vName
             End Get
         End Property
         Public Function GetField(fieldName As String) As Field
@@ -164,27 +146,15 @@ Namespace Autodesk.Revit.DB.ExtensibleStorage
             If valueType IsNot field.ValueType Then Throw New ArgumentException("The field " & field.FieldName & " holds " & field.ValueType.Name & ", not " & valueType.Name & ".")
             Return field.FieldName
         End Function
-        Private Function FieldNamed(fieldName As String) As Field
-            If Not IsValid() Then Throw New InvalidOperationException("The entity is not valid.")
-            Dim f = vSchema.GetField(fieldName)
-            If f Is Nothing Then Throw New ArgumentException("The schema has no field named " & fieldName & ".")
-            Return f
-        End Function
 
         Public Sub [Set](Of FieldType)(field As Field, value As FieldType)
             vValues(CheckField(field, GetType(FieldType))) = value
-        End Sub
-        Public Sub [Set](Of FieldType)(fieldName As String, value As FieldType)
-            [Set](FieldNamed(fieldName), value)
         End Sub
         Public Function [Get](Of FieldType)(field As Field) As FieldType
             Dim v As Object = Nothing
             If vValues.TryGetValue(CheckField(field, GetType(FieldType)), v) Then Return CType(v, FieldType)
             If GetType(FieldType) Is GetType(String) Then Return CType(CObj(""), FieldType)
             Return Nothing
-        End Function
-        Public Function [Get](Of FieldType)(fieldName As String) As FieldType
-            Return [Get](Of FieldType)(FieldNamed(fieldName))
         End Function
     End Class
 
