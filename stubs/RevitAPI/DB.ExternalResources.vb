@@ -14,7 +14,6 @@ Namespace Autodesk.Revit.DB
     Public Class ExternalResourceTypes
         Public Class BuiltInExternalResourceTypes
             Public Shared ReadOnly Property KeynoteTable As New ExternalResourceType(New Guid("4b0e2f6a-9d1c-4a7e-8f3b-2c6d5e7a9b01"))
-            Public Shared ReadOnly Property AssemblyCodeTable As New ExternalResourceType(New Guid("4b0e2f6a-9d1c-4a7e-8f3b-2c6d5e7a9b02"))
         End Class
     End Class
 
@@ -71,7 +70,6 @@ Namespace Autodesk.Revit.DB
     End Class
 
     Public Class ExternalResourceLoadContent
-        Implements IDisposable
         Private vStatus As ExternalResourceLoadStatus = ExternalResourceLoadStatus.Uninitialized
         Public Property Version As String = ""
         Public Property LoadStatus As ExternalResourceLoadStatus
@@ -88,8 +86,6 @@ Namespace Autodesk.Revit.DB
         Friend Overridable Function IsComplete() As Boolean
             Return True
         End Function
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
     Public Class KeyBasedTreeEntry
