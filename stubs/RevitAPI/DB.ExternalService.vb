@@ -12,7 +12,6 @@ Namespace Autodesk.Revit.DB.ExternalService
     Public Class ExternalServices
         Public Class BuiltInExternalServices
             Public Shared ReadOnly Property ExternalResourceService As New ExternalServiceId(New Guid("7e1a1c8b-3c55-4a3e-9a1c-5b0c2d1e4f01"))
-            Public Shared ReadOnly Property ExternalResourceUIService As New ExternalServiceId(New Guid("7e1a1c8b-3c55-4a3e-9a1c-5b0c2d1e4f02"))
         End Class
     End Class
 
@@ -30,20 +29,13 @@ Namespace Autodesk.Revit.DB.ExternalService
     Public Module ExternalServiceTypes
     Public Class ExternalService
         Private vId As ExternalServiceId
-        Private vName As String
         Private ReadOnly vServers As New List(Of IExternalServer)
-        Friend Sub New(id As ExternalServiceId, name As String)
+        Friend Sub New(id As ExternalServiceId)
             vId = id
-            vName = name
         End Sub
         Public ReadOnly Property ServiceId As ExternalServiceId
             Get
                 Return vId
-            End Get
-        End Property
-        Public ReadOnly Property Name As String
-            Get
-                Return vName
             End Get
         End Property
         Public Sub AddServer(server As IExternalServer)
@@ -70,8 +62,7 @@ Namespace Autodesk.Revit.DB.ExternalService
 
     Public NotInheritable Class ExternalServiceRegistry
         Private Shared ReadOnly vServices As New List(Of ExternalService) From {
-            New ExternalService(ExternalServices.BuiltInExternalServices.ExternalResourceService, "External Resource Service"),
-            New ExternalService(ExternalServices.BuiltInExternalServices.ExternalResourceUIService, "External Resource UI Service")}
+            New ExternalService(ExternalServices.BuiltInExternalServices.ExternalResourceService)}
         Private Sub New()
         End Sub
         Public Shared Function GetService(serviceId As ExternalServiceId) As ExternalService
