@@ -83,7 +83,7 @@ Namespace Autodesk.Revit.DB
         Private vName As String
         Private Sub New(bic As BuiltInCategory)
             vBic = bic
-            ' "OST_GenericModel" -> "Generic Model"
+            ' "OST_KeynoteTags" -> "Keynote Tags"
             vName = Text.RegularExpressions.Regex.Replace(bic.ToString().Replace("OST_", ""), "([a-z])([A-Z])", "$1 $2")
         End Sub
         Public Shared Function GetCategory(doc As Document, categoryId As BuiltInCategory) As Category
