@@ -240,29 +240,36 @@ Public Class ExtApp
                 Dim resp As TaskDialogResult = DTaskDialog.Show()
 
                 If resp = TaskDialogResult.Yes Then
-                    ' ManRefresh is True while these parameters are written, and it is reset after
-                    ' the loop.
+                    ' ManRefresh is True while these parameters are written in one transaction, and
+                    ' it is reset afterwards, also when a write fails.
                     ManRefresh = True
+                    Try
+                        Using t As New Transaction(doc, "Orphan Keynotes")
+                            t.Start()
 
-                    ' The second pass uses the same filter as the first, so exactly the values
-                    ' listed in the dialog are replaced with "Orphaned".
-                    For Each sym As ElementId In loadedFamily.GetFamilySymbolIds()
-                        Dim ftSym As FamilySymbol = TryCast(doc.GetElement(sym), FamilySymbol)
+                            ' The second pass uses the same filter as the first, so exactly the values
+                            ' listed in the dialog are replaced with "Orphaned".
+                            For Each sym As ElementId In loadedFamily.GetFamilySymbolIds()
+                                Dim ftSym As FamilySymbol = TryCast(doc.GetElement(sym), FamilySymbol)
 
-                        If Not ftSym Is Nothing Then
-                            Dim kpParm As Parameter = ftSym.LookupParameter("Keynote")
+                                If Not ftSym Is Nothing Then
+                                    Dim kpParm As Parameter = ftSym.LookupParameter("Keynote")
 
-                            If Not kpParm Is Nothing Then
-                                Dim kpParmValue As String = kpParm.AsString()
+                                    If Not kpParm Is Nothing Then
+                                        Dim kpParmValue As String = kpParm.AsString()
 
-                                If Not kpParmValue Is Nothing Then
-                                    kpParm.Set("Orphaned")
+                                        If Not kpParmValue Is Nothing Then
+                                            kpParm.Set("Orphaned")
+                                        End If
+                                    End If
                                 End If
-                            End If
-                        End If
-                    Next
+                            Next
 
-                    ManRefresh = False
+                            t.Commit()
+                        End Using
+                    Finally
+                        ManRefresh = False
+                    End Try
                 End If
 
             End If
@@ -594,8 +601,7 @@ Public Class ExtApp
     ''' Journals are named Journal_&lt;day of year&gt;.txt and pruned by comparing day numbers. On
     ''' day 40 the cutoff is 33, so Journal_32 is deleted and Journal_33 to Journal_40 are kept.
     ''' Early in January the cutoff is negative, so nothing is pruned and last year's files stay
-    ''' until their number drops below the cutoff. Any file in the folder whose name is not a plain
-    ''' number makes Convert.ToInt32 throw, and that makes OnStartup return Failed.
+    ''' until their number drops below the cutoff. Any other file in the folder is left alone.
     ''' </summary>
     Private Sub setupJournal()
 
@@ -616,9 +622,9 @@ Public Class ExtApp
 
             fileName = fileName.Replace(".txt", "")
             fileName = fileName.Replace("Journal_", "")
-            Dim dayCal As Integer = Convert.ToInt32(fileName)
+            Dim dayCal As Integer
 
-            If dayCal < d_day Then
+            If Integer.TryParse(fileName, dayCal) AndAlso dayCal < d_day Then
                 jf.Add(d_file.FullName)
             End If
 
@@ -655,9 +661,9 @@ Public Class ExtApp
         Dim doc As Autodesk.Revit.DB.Document = CType(args, Autodesk.Revit.DB.Events.DocumentSynchronizedWithCentralEventArgs).Document
 
         vmMain = SharedCode.SharedVM
-        SharedCode.SharedVM.PBarVisibility = Visibility.Visible
 
         If vmMain IsNot Nothing Then
+            SharedCode.SharedVM.PBarVisibility = Visibility.Visible
             Dim proj As Cl_SelectedProject = SharedCode.readPGUIDData(doc)
 
             If proj IsNot Nothing Then
@@ -675,11 +681,10 @@ Public Class ExtApp
                 Await SharedCode.SharedVM.GenerateSpecDetailSource()
             End If
 
+            SharedCode.SharedVM.PBarVisibility = Visibility.Hidden
         End If
 
         SharedCode.Logger("Finshed Reloading Spec... ")
-
-        SharedCode.SharedVM.PBarVisibility = Visibility.Hidden
 
     End Sub
 

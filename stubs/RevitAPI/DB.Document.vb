@@ -87,6 +87,11 @@ Namespace Autodesk.Revit.DB
             vById.Remove(e.Id)
         End Sub
 
+        ' As in Revit, the model is changed only inside a transaction.
+        Friend Sub RequireTransaction()
+            If OpenTransaction Is Nothing Then Throw New InvalidOperationException("Attempt to modify the model outside of transaction.")
+        End Sub
+
         ' Records a change of element e (parameterId Nothing for other changes) in the open transaction.
         Friend Sub RecordChange(e As Element, parameterId As ElementId, undo As Action)
             Borrow(e.Id)
@@ -162,6 +167,7 @@ Namespace Autodesk.Revit.DB
     ''' One open transaction per document. Commit runs the registered updaters whose triggers match
     ''' the elements added or changed in it; RollBack undoes those changes.
     Public Class Transaction
+        Implements IDisposable
         Private vDocument As Document
         Private vStatus As TransactionStatus = TransactionStatus.Uninitialized
         Friend ReadOnly Added As New List(Of ElementId)
@@ -200,6 +206,11 @@ Namespace Autodesk.Revit.DB
             vStatus = TransactionStatus.RolledBack
             Return vStatus
         End Function
+
+        ''' A transaction still started when disposed is rolled back, as in Revit.
+        Public Sub Dispose() Implements IDisposable.Dispose
+            If vStatus = TransactionStatus.Started Then RollBack()
+        End Sub
     End Class
 
     Public Enum CheckoutStatus

@@ -152,6 +152,7 @@ Namespace Autodesk.Revit.DB
         End Function
         Private Function SetValue(value As Object) As Boolean
             If vReadOnly Then Throw New InvalidOperationException("The parameter is read-only.")
+            vElement.Document.RequireTransaction()
             Dim old = vValue
             vValue = value
             vElement.Document.RecordChange(vElement, vId, Sub() vValue = old)
@@ -230,6 +231,7 @@ Namespace Autodesk.Revit.DB
         End Function
         Public Sub SetEntity(entity As Entity)
             If entity Is Nothing OrElse Not entity.IsValid() Then Throw New ArgumentException("The entity is not valid.")
+            vDocument.RequireTransaction()
             Dim g = entity.Schema.GUID
             Dim old As Entity = Nothing
             Dim had = vEntities.TryGetValue(g, old)
@@ -237,6 +239,7 @@ Namespace Autodesk.Revit.DB
             vDocument.RecordChange(Me, Nothing, Sub() If had Then vEntities(g) = old Else vEntities.Remove(g))
         End Sub
         Public Function DeleteEntity(schema As Schema) As Boolean
+            vDocument.RequireTransaction()
             Dim g = schema.GUID
             Dim old As Entity = Nothing
             If Not vEntities.TryGetValue(g, old) Then Return False

@@ -10,7 +10,7 @@ Public Class FamilyLoadTests
         AddHandler doc.Application.FamilyLoadedIntoDocument, AddressOf ext.Application_FamilyLoadedIntoDocument
         Dim family As New Family(doc, "Door", BuiltInCategory.OST_Doors)
         Dim keynoted As New FamilySymbol(family, "910 x 2100")
-        keynoted.LookupParameter("Keynote").Set("08 11 00")
+        SetKeynote(keynoted, "08 11 00")
         Dim plain As New FamilySymbol(family, "810 x 2100")
         doc.LoadFamily(family)
         Return {keynoted, plain}

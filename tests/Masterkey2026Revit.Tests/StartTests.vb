@@ -15,6 +15,8 @@ Public Class StartTests
         Dim today = Date.Today.DayOfYear
         File.WriteAllText(JournalFolder & "Journal_" & (today - 8).ToString() & ".txt", "")
         File.WriteAllText(JournalFolder & "Journal_" & (today - 7).ToString() & ".txt", "")
+        ' A file that is not a journal is left alone and does not stop the start.
+        File.WriteAllText(JournalFolder & "desktop.ini", "")
         File.WriteAllText(LocalFolder & "APIServer.txt", "http://127.0.0.1:5080")
         Try
             Call New ExtApp().OnStartup(NewSession())
@@ -26,8 +28,10 @@ Public Class StartTests
             Assert.Contains("API Address being used => http://127.0.0.1:5080", journal)
             Assert.False(File.Exists(JournalFolder & "Journal_" & (today - 8).ToString() & ".txt"))
             Assert.True(File.Exists(JournalFolder & "Journal_" & (today - 7).ToString() & ".txt"))
+            Assert.True(File.Exists(JournalFolder & "desktop.ini"))
         Finally
             File.Delete(LocalFolder & "APIServer.txt")
+            File.Delete(JournalFolder & "desktop.ini")
         End Try
     End Sub
 
