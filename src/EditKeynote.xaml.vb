@@ -65,7 +65,7 @@ Class EditKeynote
 #Region " text box event handlers "
     Private Sub KeynoteNote_TextChanged(sender As Object, e As TextChangedEventArgs)
         RemoveHandler KeynoteNote.TextChanged, AddressOf KeynoteNote_TextChanged
-        If KeynoteNote.Text <> "" And txtKeynoteNo.Text <> "" Then btnOK.IsEnabled = True
+        If KeynoteNote.Text <> "" And txtKeynoteNo.Text <> "" And lblError.Visibility <> Visibility.Visible Then btnOK.IsEnabled = True
         Dim selStart As Integer = KeynoteNote.SelectionStart
         Dim selLen As Integer = KeynoteNote.SelectionLength
         KeynoteNote.Text = CStr(SharedCode.formatCaseString(KeynoteNote.Text))

@@ -19,70 +19,72 @@ Public Class ExtEvent_ReloadSpec
     ' The method that Revit will invoke in context
     Public Sub Execute(app As UIApplication) Implements IExternalEventHandler.Execute
 
-        ' Every exit path must reset ManRefresh and hide the progress bar, both here and in the
-        ' early exit below.
+        ' A Finally resets ManRefresh and hides the progress bar on every exit path, the early
+        ' exit below and a failure included.
         ManRefresh = True
-        SharedVM.Status = "Reloading Spec... "
-        SharedVM.PBarVisibility = Visibility.Visible
-        Dim keyTable = KeynoteTable.GetKeynoteTable(app.ActiveUIDocument.Document)
+        Try
+            SharedVM.Status = "Reloading Spec... "
+            SharedVM.PBarVisibility = Visibility.Visible
+            Dim keyTable = KeynoteTable.GetKeynoteTable(app.ActiveUIDocument.Document)
 
-        If app.ActiveUIDocument.Document.IsWorkshared Then
-            Dim OwnerName As String = ""
-            ' GetCheckoutStatus fills OwnerName by reference, so the message below can name the
-            ' holder.
-            Dim status As CheckoutStatus = WorksharingUtils.GetCheckoutStatus(app.ActiveUIDocument.Document, keyTable.Id, OwnerName)
+            If app.ActiveUIDocument.Document.IsWorkshared Then
+                Dim OwnerName As String = ""
+                ' GetCheckoutStatus fills OwnerName by reference, so the message below can name the
+                ' holder.
+                Dim status As CheckoutStatus = WorksharingUtils.GetCheckoutStatus(app.ActiveUIDocument.Document, keyTable.Id, OwnerName)
 
-            ' Only ownership by another user stops the reload. Unowned, or owned by the current
-            ' user, carries on.
-            If status = CheckoutStatus.OwnedByOtherUser Then
-                ' The Keynote Table is checked out by another user.
-                Dim message As String = "The Keynote Table is currently checked out by " & OwnerName & ". Please try again later."
-                TaskDialog.Show("Keynote Table Checked Out", message)
-                SharedVM.PBarVisibility = Visibility.Hidden
-                ManRefresh = False
-                Exit Sub
-            Else
+                ' Only ownership by another user stops the reload. Unowned, or owned by the current
+                ' user, carries on.
+                If status = CheckoutStatus.OwnedByOtherUser Then
+                    ' The Keynote Table is checked out by another user.
+                    Dim message As String = "The Keynote Table is currently checked out by " & OwnerName & ". Please try again later."
+                    TaskDialog.Show("Keynote Table Checked Out", message)
+                    SharedVM.PBarVisibility = Visibility.Hidden
+                    ManRefresh = False
+                    Exit Sub
+                Else
 
+                End If
             End If
-        End If
 
 
-        Dim GetModelUpdatesStatus As ModelUpdatesStatus
+            Dim GetModelUpdatesStatus As ModelUpdatesStatus
 
 
-        If app.ActiveUIDocument.Document.IsWorkshared Then
-            ' When central holds a newer keynote table element, ReloadLatest pulls it from central
-            ' instead of reloading the external file.
-            GetModelUpdatesStatus = WorksharingUtils.GetModelUpdatesStatus(app.ActiveUIDocument.Document, keyTable.Id)
-            If GetModelUpdatesStatus = ModelUpdatesStatus.UpdatedInCentral Then
-                Dim options As ReloadLatestOptions = New ReloadLatestOptions()
-                app.ActiveUIDocument.Document.ReloadLatest(options)
+            If app.ActiveUIDocument.Document.IsWorkshared Then
+                ' When central holds a newer keynote table element, ReloadLatest pulls it from central
+                ' instead of reloading the external file.
+                GetModelUpdatesStatus = WorksharingUtils.GetModelUpdatesStatus(app.ActiveUIDocument.Document, keyTable.Id)
+                If GetModelUpdatesStatus = ModelUpdatesStatus.UpdatedInCentral Then
+                    Dim options As ReloadLatestOptions = New ReloadLatestOptions()
+                    app.ActiveUIDocument.Document.ReloadLatest(options)
+                Else
+
+                    reloadResource(app.ActiveUIDocument.Document)
+                End If
             Else
-
                 reloadResource(app.ActiveUIDocument.Document)
             End If
-        Else
-            reloadResource(app.ActiveUIDocument.Document)
-        End If
 
-        ' Runs after either reload path and before synchronising, so its changes go to central in
-        ' the same sync.
-        reconcileElements(app.ActiveUIDocument.Document)
+            ' Runs after either reload path and before synchronising, so its changes go to central in
+            ' the same sync.
+            reconcileElements(app.ActiveUIDocument.Document)
 
 
-        If app.ActiveUIDocument.Document.IsWorkshared Then
-            ' Synchronise first, then give back every element and workset this user borrowed.
-            app.ActiveUIDocument.Document.SynchronizeWithCentral(New TransactWithCentralOptions(), New SynchronizeWithCentralOptions())
-            RelinquishAllBorrowedElements(app.ActiveUIDocument.Document)
-        Else
-            ' Only the non-workshared path regenerates the spec detail source here.
-            Logger("Finshed Reloading Spec... ")
-            SharedVM.UseCache = True
-            SharedVM.GenerateSpecDetailSource()
-        End If
-
-        SharedVM.PBarVisibility = Visibility.Hidden
-        ManRefresh = False
+            If app.ActiveUIDocument.Document.IsWorkshared Then
+                ' Synchronise first, then give back every element and workset this user borrowed.
+                app.ActiveUIDocument.Document.SynchronizeWithCentral(New TransactWithCentralOptions(), New SynchronizeWithCentralOptions())
+                RelinquishAllBorrowedElements(app.ActiveUIDocument.Document)
+            Else
+                ' Only the non-workshared path regenerates the spec detail source here.
+                Logger("Finshed Reloading Spec... ")
+                SharedVM.UseCache = True
+                SharedVM.GenerateSpecDetailSource()
+            End If
+        Finally
+            SharedVM.PBarVisibility = Visibility.Hidden
+            ManRefresh = False
+        End Try
     End Sub
 
     ''' <summary>
@@ -214,7 +216,8 @@ Public Class ExtEvent_ReloadSpec
 
     ''' <summary>
     ''' Reloads the keynote table from its external resource in its own transaction. The transaction
-    ''' is rolled back when the load status is Failure. Exceptions are logged, not rethrown.
+    ''' is rolled back when the load status is Failure or the reload throws. Exceptions are logged,
+    ''' not rethrown.
     ''' </summary>
     Private Sub reloadResource(doc As Document)
         Dim LoadInfo As New KeyBasedTreeEntriesLoadResults
@@ -229,15 +232,19 @@ Public Class ExtEvent_ReloadSpec
 
             Logger("Keynote Table version before Reload = " & myExternalFileReference.Version.ToString)
 
-            Dim t As Transaction = New Transaction(doc, "Reload")
-            t.Start()
-            Dim ss = keyTable.Reload(LoadInfo)
+            Dim ss As ExternalResourceLoadStatus
+            ' A reload that throws leaves the Using with the transaction started, and disposing
+            ' rolls it back.
+            Using t As Transaction = New Transaction(doc, "Reload")
+                t.Start()
+                ss = keyTable.Reload(LoadInfo)
 
-            If ss = ExternalResourceLoadStatus.Failure Then
-                t.RollBack()
-            Else
-                t.Commit()
-            End If
+                If ss = ExternalResourceLoadStatus.Failure Then
+                    t.RollBack()
+                Else
+                    t.Commit()
+                End If
+            End Using
 
 
             Dim myExternalFileReference2 As ExternalResourceReference = keyTable.GetExternalResourceReference(ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable)

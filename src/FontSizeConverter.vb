@@ -9,7 +9,7 @@ Public Class FontSizeConverter
 
     ''' <summary>
     ''' Codes 0 and 1 return 16 and every other code returns 14. Nothing converts to 0, so it also
-    ''' gets 16. The result is a boxed Integer.
+    ''' gets 16. The result is a boxed Double, the type of a font size.
     ''' </summary>
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
         ' Ensure the value is an integer
@@ -24,8 +24,8 @@ Public Class FontSizeConverter
 
         ' Return type based on boolean value
         If boolValue = 0 Or boolValue = 1 Then
-            Return 16
-        Else : Return 14
+            Return 16.0
+        Else : Return 14.0
         End If
 
     End Function

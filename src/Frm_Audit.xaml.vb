@@ -32,7 +32,7 @@ Public Class Frm_Audit
                                 ' case-insensitive.
                                 If item.NewAssignedKeynote.ToLower = " leave unassigned" Then
                                     item.NewAssignedKeynote = kn.KeyNoteNo
-                                    item.Modified = False
+                                    item.Modified = True
                                 Else
                                     item.NewAssignedKeynote = kn.KeyNoteNo
                                     item.Modified = True
@@ -74,32 +74,36 @@ Public Class Frm_Audit
                         Else
 
                             ' One transaction per element, so each assignment commits separately.
-                            Dim t = New Transaction(_doc, "Assign Keynote")
-                            t.Start()
-                            Try
-                                Dim keyToSave = item.NewAssignedKeynote
-                                ' "remove keynote" in any case is stored as an empty string, which
-                                ' clears the parameter.
-                                If keyToSave.ToLower = "remove keynote" Then
-                                    keyToSave = ""
-                                End If
-                                ' ElementID is held as text and parsed as a 64-bit id.
-                                Dim elementId As ElementId = New ElementId(Long.Parse(item.ElementID))
-                                Dim element As Element = _doc.GetElement(elementId)
+                            ' A failed write is rolled back when the transaction is disposed, and its
+                            ' row stays in the grid.
+                            Using t = New Transaction(_doc, "Assign Keynote")
+                                t.Start()
+                                Try
+                                    Dim keyToSave = item.NewAssignedKeynote
+                                    ' "remove keynote" in any case is stored as an empty string, which
+                                    ' clears the parameter.
+                                    If keyToSave.ToLower = "remove keynote" Then
+                                        keyToSave = ""
+                                    End If
+                                    ' ElementID is held as text and parsed as a 64-bit id.
+                                    Dim elementId As ElementId = New ElementId(Long.Parse(item.ElementID))
+                                    Dim element As Element = _doc.GetElement(elementId)
 
-                                Dim KeynoteParameter As Parameter = element.LookupParameter("Keynote")
-                                If KeynoteParameter IsNot Nothing Then
-                                    KeynoteParameter.Set(keyToSave)
-                                Else
-                                    MsgBox("Keynote parameter not found")
-                                End If
-                            Catch ex As Exception
-                                MsgBox(ex.Message.ToString & vbNewLine & ex.StackTrace.ToString)
-                            End Try
-                            t.Commit()
+                                    Dim KeynoteParameter As Parameter = element.LookupParameter("Keynote")
+                                    If KeynoteParameter IsNot Nothing Then
+                                        KeynoteParameter.Set(keyToSave)
+                                    Else
+                                        MsgBox("Keynote parameter not found")
+                                    End If
+                                Catch ex As Exception
+                                    MsgBox(ex.Message.ToString & vbNewLine & ex.StackTrace.ToString)
+                                    Continue For
+                                End Try
+                                t.Commit()
+                            End Using
                         End If
                         ' Every processed row leaves the grid, including rows whose keynote was
-                        ' unchanged.
+                        ' unchanged; a row whose write failed stays.
                         yy.ElementAssignments.Remove(item)
                     Next
                 End If

@@ -21,13 +21,12 @@ Partial Public Class MKPalette
             'Completed
             Dim myGroupedList_Done As IEnumerable(Of IGrouping(Of String, NS_SpecSummary.SpecData)) = myViewModel.Mk_SpecSummary.data.specData.Where(Function(x) x.spectype = "Internal" AndAlso x.specStatus = "Complete").OrderBy(Function(v) v.projectName).GroupBy(Function(v) v.projectName)
 
-            ' The first Internal spec supplies the practice name. With no Internal spec,
-            ' FirstOrDefault returns Nothing, reading practiceName throws, and the empty Catch
-            ' leaves both the tree and the label unchanged.
+            ' The first Internal spec supplies the practice name. With no Internal spec the name
+            ' is empty and the tree, shared specs included, is still built.
             Dim myCompanyName As String
 
             'pick up first internal instance to get private data (Practice Name)
-            myCompanyName = myViewModel.Mk_SpecSummary.data.specData.FirstOrDefault(Function(x) x.spectype = "Internal").practiceName
+            myCompanyName = myViewModel.Mk_SpecSummary.data.specData.FirstOrDefault(Function(x) x.spectype = "Internal")?.practiceName
 
             myViewModel.TopLabel = myCompanyName & " - Specifications"
 
@@ -296,10 +295,11 @@ Partial Public Class MKPalette
                     For Each itemB In myVM.MkNodeInfo_SpecDetail
                         If itemB.Title.ToString.ToLower.Contains(item) Then
                             'lvl1 Title Match
-                            Dim lvl01 As NodeData_SpecDetail = itemB
-                            ' A title match keeps the top-level node but with its children
-                            ' cleared.
-                            lvl01.SubNodes.Clear()
+                            ' A title match keeps a copy of the top-level node without its
+                            ' children; the node itself, shared with the unfiltered tree, keeps them.
+                            Dim lvl01 As NodeData_SpecDetail = New NodeData_SpecDetail With {.cl_kn_NextGenDoc = itemB.cl_kn_NextGenDoc, .LineTwoText = itemB.LineTwoText, .IsSoftDeleted = itemB.IsSoftDeleted,
+                                .IsExpanded = itemB.IsExpanded, .DetailNoteViz = itemB.DetailNoteViz, .MkRawNodeData = itemB.MkRawNodeData, .NodeStyle = itemB.NodeStyle, .Number = itemB.Number,
+                                .pNodeNumber = itemB.pNodeNumber, .Title = itemB.Title, .SubNodes = New ObservableCollection(Of NodeData_SpecDetail), .UpToDate = itemB.UpToDate}
                             Matches.Add(lvl01)
 
                         End If

@@ -106,8 +106,10 @@ Partial Public Class MKPalette
 
                         For Each node As NodeData_SpecSummary In myViewModel.MkNodeInfo_SpecSummary
                             If node.Title.ToString.ToLower.Contains(strItem.ToLower) Then
-                                Dim parentNode As NodeData_SpecSummary = node
-                                parentNode.SubNodes.Clear()
+                                ' A copy without children: the node itself, shared with the
+                                ' snapshot, keeps them.
+                                Dim parentNode As New NodeData_SpecSummary With {.Id = node.Id, .Title = node.Title, .ParentNode = node.ParentNode, .MkData = node.MkData,
+                                    .SubNodes = New ObservableCollection(Of NodeData_SpecSummary), .Level = node.Level}
                                 tmpNodeLst.Add(parentNode)
                             End If
                             ' Fills tmpNodeLst with matches below node and fullTmpNodeLst with
@@ -120,10 +122,13 @@ Partial Public Class MKPalette
 
                         ' Each match is hung under copies of up to three ancestor levels, found by
                         ' ParentNode in fullTmpNodeLst. Copies get their own empty SubNodes, so
-                        ' the snapshot's children are not altered when matches are added.
+                        ' the snapshot's children are not altered when matches are added. The
+                        ' topmost node of a chain, or a match without a parent, enters the result.
                         For Each filteredListItem As NodeData_SpecSummary In tmpNodeLst
 
-                            If filteredListItem.ParentNode IsNot Nothing Then
+                            If filteredListItem.ParentNode Is Nothing Then
+                                filteredLst.Add(filteredListItem)
+                            Else
                                 Dim pNode As NodeData_SpecSummary
                                 ' fullTmpNodeLst holds every node visited in this pass. When the
                                 ' parent Id is not found there, the match is left out of the
@@ -147,7 +152,9 @@ Partial Public Class MKPalette
                                         }
                                         ppNode.SubNodes.Add(filteredListItem)
 
-                                        If ppNode.ParentNode IsNot Nothing Then
+                                        If ppNode.ParentNode Is Nothing Then
+                                            filteredLst.Add(ppNode)
+                                        Else
                                             Dim pNode_lvTwo As NodeData_SpecSummary
                                             pNode_lvTwo = fullTmpNodeLst.Where(Function(x) x.Id = ppNode.ParentNode).FirstOrDefault
 
@@ -167,25 +174,29 @@ Partial Public Class MKPalette
                                                     }
                                                     ppNode_lvTwo.SubNodes.Add(ppNode)
 
-                                                    If ppNode_lvTwo.ParentNode IsNot Nothing Then
+                                                    If ppNode_lvTwo.ParentNode Is Nothing Then
+                                                        filteredLst.Add(ppNode_lvTwo)
+                                                    Else
                                                         Dim pNode_lvThree As NodeData_SpecSummary
 
                                                         pNode_lvThree = fullTmpNodeLst.Where(Function(x) x.Id = ppNode_lvTwo.ParentNode).FirstOrDefault
 
                                                         If pNode_lvThree IsNot Nothing Then
-                                                            Dim ppNode_lvThree As New NodeData_SpecSummary With {
-                                                                .Id = pNode_lvThree.Id,
-                                                                .Title = pNode_lvThree.Title,
-                                                                .ParentNode = pNode_lvThree.ParentNode,
-                                                                .MkData = pNode_lvThree.MkData,
-                                                                .Level = pNode_lvThree.Level,
-                                                                .SubNodes = New ObservableCollection(Of NodeData_SpecSummary)
-                                                            }
+                                                            ' An ancestor already in the result, such as the
+                                                            ' root, takes the chain instead of a second copy.
+                                                            Dim ppNode_lvThree As NodeData_SpecSummary = getParentNode(pNode_lvThree.Id, filteredLst)
+                                                            If ppNode_lvThree Is Nothing Then
+                                                                ppNode_lvThree = New NodeData_SpecSummary With {
+                                                                    .Id = pNode_lvThree.Id,
+                                                                    .Title = pNode_lvThree.Title,
+                                                                    .ParentNode = pNode_lvThree.ParentNode,
+                                                                    .MkData = pNode_lvThree.MkData,
+                                                                    .Level = pNode_lvThree.Level,
+                                                                    .SubNodes = New ObservableCollection(Of NodeData_SpecSummary)
+                                                                }
+                                                                filteredLst.Add(ppNode_lvThree)
+                                                            End If
                                                             ppNode_lvThree.SubNodes.Add(ppNode_lvTwo)
-                                                            ' A new ancestor chain enters the result only
-                                                            ' through the third-level copy. The lower copies
-                                                            ' hang beneath it.
-                                                            filteredLst.Add(ppNode_lvThree)
                                                         End If
                                                     End If
 
@@ -645,7 +656,7 @@ Partial Public Class MKPalette
             If Me.treeView.Dispatcher.CheckAccess() Then
                 myTree = Me.treeView
             Else
-                Me.treeView.Dispatcher.BeginInvoke(
+                Me.treeView.Dispatcher.Invoke(
                                 Sub()
                                     myTree = Me.treeView
 

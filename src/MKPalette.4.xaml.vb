@@ -86,7 +86,10 @@ Partial Public Class MKPalette
                                         vm.Status = "MasterKey and Revit are in Sync"
                                     End If
                                 Else
-                                    vm.TopLabel = vm.SpecDataRoot.data.specData.specification.projectName & " - " & vm.SpecDataRoot.data.specData.specification.specificationName
+                                    ' Nothing while the first load is still running.
+                                    If vm.SpecDataRoot IsNot Nothing Then
+                                        vm.TopLabel = vm.SpecDataRoot.data.specData.specification.projectName & " - " & vm.SpecDataRoot.data.specData.specification.specificationName
+                                    End If
 
                                     If vm.IsUpToDate = False Then
                                         vm.Status = "MasterKey and Revit are out of Sync"
@@ -183,7 +186,8 @@ Partial Public Class MKPalette
                     webview2.Source = uri
                     webview2.CoreWebView2.Settings.AreDevToolsEnabled = False
                     Dim script = "document.documentElement.style.overflow = 'hidden';"
-                    Await webview2.ExecuteScriptAsync(script)
+                    ' The script runs once the page has loaded, not on the blank document before it.
+                    AddHandler webview2.NavigationCompleted, Async Sub(s, a) Await webview2.ExecuteScriptAsync(script)
 
                     _webBrowserMasterBIMInitialized = True
                 End If
@@ -250,8 +254,10 @@ Partial Public Class MKPalette
 
                 ' Only a state of "1" caches the summary and builds the tree. Any
                 ' other state logs out and sends the user back to tab 0 with the
-                ' server's title and description.
-                If SpecSummary.state = "1" Then
+                ' server's title and description. With no answer at all the list
+                ' stays empty and is fetched again on the next visit.
+                If SpecSummary Is Nothing Then
+                ElseIf SpecSummary.state = "1" Then
                     vm.Mk_SpecSummary = SpecSummary
                     ' The keynote display settings come from the summary, so they
                     ' are refreshed only when it is fetched.
@@ -266,7 +272,7 @@ Partial Public Class MKPalette
                 End If
             End Using
         Else
-            Dim companyName = vm.Mk_SpecSummary.data.specData.ToList.Where(Function(x) x.spectype = "Internal").FirstOrDefault.practiceName
+            Dim companyName = vm.Mk_SpecSummary.data.specData.ToList.Where(Function(x) x.spectype = "Internal").FirstOrDefault?.practiceName
             vm.TopLabel = companyName & " - Specifications"
         End If
 

@@ -192,19 +192,30 @@ Partial Public Class MKPalette
         myVM_VM.LoggedIn = Not myVM_VM.LoggedIn
 
         ' LoggedIn was toggled above, but each outcome below sets it explicitly.
-        Dim client As New HttpClient
-        Dim loginAccount = New Account() With {
-            .grant_type = "password",
-            .username = myVM_VM.Mk_Credentials.UserEmail,
-            .password = myVM_VM.Mk_Credentials.UserPassword,
-            .userStatCADDesc = "string",
-            .userStatOS = "string"
-            }
-        Dim response = client.PostAsJsonAsync(mkAPIAddress & "/mk3/accounts", loginAccount).Result
+        Dim response As HttpResponseMessage
+        Using client As New HttpClient
+            Dim loginAccount = New Account() With {
+                .grant_type = "password",
+                .username = myVM_VM.Mk_Credentials.UserEmail,
+                .password = myVM_VM.Mk_Credentials.UserPassword,
+                .userStatCADDesc = "string",
+                .userStatOS = "string"
+                }
+            ' A request that fails, such as with no network, is shown on the login tab like a
+            ' refused status.
+            Try
+                response = Await client.PostAsJsonAsync(mkAPIAddress & "/mk3/accounts", loginAccount)
+            Catch ex As Exception
+                myVM_VM.Mk_Credentials.Message = "Error" & vbCrLf & vbCrLf & ex.Message
+                myVM_VM.LoggedIn = False
+                myVM_VM.SelectedTabIndex = 0 'redirect to login tab
+                Exit Sub
+            End Try
+        End Using
 
         ' Only HTTP 200 is read. Login success is then decided by state "1" in the body.
         If response.StatusCode = HttpStatusCode.OK Then
-            Dim jsonString = response.Content.ReadAsStringAsync().Result
+            Dim jsonString = Await response.Content.ReadAsStringAsync()
             Dim myData = JsonConvert.DeserializeObject(Of Account_Ret)(jsonString)
             If myData.state = "1" Then
                 ' SharedVM already holds this view model (set in New). The view-activation handler
@@ -270,8 +281,10 @@ Partial Public Class MKPalette
 
 
                             ' Any state other than "1" is treated as an expired session and logs
-                            ' the user out.
-                            If mySAPI.state = "1" Then
+                            ' the user out. With no answer at all the list is fetched again when
+                            ' tab 1 opens.
+                            If mySAPI Is Nothing Then
+                            ElseIf mySAPI.state = "1" Then
                                 myVM_VM.Mk_SpecSummary = mySAPI
                                 myVM_VM.Mk_Credentials.KeynoteDisplayPrefID = mySAPI.data.keynoteDisplayPrefID
                                 myVM_VM.Mk_Credentials.KeynoteDisplayExceptions = mySAPI.data.keynoteDisplayExceptions
@@ -280,6 +293,7 @@ Partial Public Class MKPalette
                                 myVM_VM.LoggedIn = False 'force user to logout because the session expired
                                 myVM_VM.Mk_Credentials.Message = mySAPI.message.title & vbCrLf & vbCrLf & mySAPI.message.desc
                                 myVM_VM.SelectedTabIndex = 0 'redirect to login tab
+                                Exit Sub
                             End If
                         End Using
 
@@ -295,11 +309,17 @@ Partial Public Class MKPalette
                             'First check version against loaded cached data
                             Using _client As New HttpClient()
                                 _client.DefaultRequestHeaders.Add("sessionKey", SharedVM.Mk_Credentials.SessionToken)
-                                Dim jsonn As NS_SpecLastUpdated.SpecLastUpdated = Await _client.GetFromJsonAsync(Of NS_SpecLastUpdated.SpecLastUpdated)(
+                                Dim jsonn As NS_SpecLastUpdated.SpecLastUpdated = Nothing
+                                ' A failed request, such as an error status, discards the cache.
+                                Try
+                                    jsonn = Await _client.GetFromJsonAsync(Of NS_SpecLastUpdated.SpecLastUpdated)(
                                             mkAPIAddress & "/mk3/specs-last-updated/" & res.ProjectGUID & "?versionKey=YOUR_VERSION_KEY"
                                             )
+                                Catch ex As Exception
 
-                                If jsonn.data.dateUpdated.ToString <> fullResponse.data.specData.specification.dateUpdated.ToString Then
+                                End Try
+
+                                If jsonn Is Nothing OrElse jsonn.data.dateUpdated.ToString <> fullResponse.data.specData.specification.dateUpdated.ToString Then
                                     myVM_VM.UseCache = False
                                     SpecGUIDHasChanged = True
                                 Else

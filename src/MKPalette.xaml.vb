@@ -40,8 +40,8 @@ Partial Public Class MKPalette
         state.TabBehind = Autodesk.Revit.UI.DockablePanes.BuiltInDockablePanes.ProjectBrowser
 
         ' Finally, set the initial state of your pane.
-#End If
         data.InitialState = state
+#End If
 
         data.VisibleByDefault = True
 
@@ -391,7 +391,7 @@ Partial Public Class MKPalette
     End Sub
 
     Private Function HubConnection_Closed(ByVal exception As Exception) As Task
-        System.Windows.Forms.MessageBox.Show(String.Format("Connection closed: {0}", exception.Message))
+        System.Windows.Forms.MessageBox.Show(String.Format("Connection closed: {0}", exception?.Message))
         Return Task.CompletedTask
     End Function
 

@@ -13,9 +13,9 @@ Public Class MenuButtonsConverter
     Private Function Convert(values() As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IMultiValueConverter.Convert
         ' Ensure the values array is not null and holds exactly two booleans
         Dim imageName As Object
-        ' Input that is not exactly two Booleans returns Visibility.Collapsed here, not an image.
+        ' Input that is not exactly two Booleans gives no image.
         If values Is Nothing OrElse values.Length <> 2 OrElse Not (TypeOf values(0) Is Boolean) OrElse Not (TypeOf values(1) Is Boolean) Then
-            Return Visibility.Collapsed
+            Return Nothing
         End If
 
         Dim condition1 As Boolean = CType(values(0), Boolean)

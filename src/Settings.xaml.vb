@@ -39,16 +39,18 @@ Public Class Settings
     End Sub
     Private Function LogUserIn() As Boolean
         Try
-            Dim client As New HttpClient()
+            Dim Response As HttpResponseMessage
+            Using client As New HttpClient()
 
-            Dim _account As New Account With {
-               .grant_type = "password",
-               .username = SharedVM.Mk_Credentials.UserEmail,
-               .password = SharedVM.Mk_Credentials.UserPassword,
-               .userStatCADDesc = "string",
-               .userStatOS = "string"
-           }
-            Dim Response As HttpResponseMessage = client.PostAsJsonAsync(mkAPIAddress & "/mk3/accounts", _account).Result
+                Dim _account As New Account With {
+                   .grant_type = "password",
+                   .username = SharedVM.Mk_Credentials.UserEmail,
+                   .password = SharedVM.Mk_Credentials.UserPassword,
+                   .userStatCADDesc = "string",
+                   .userStatOS = "string"
+               }
+                Response = client.PostAsJsonAsync(mkAPIAddress & "/mk3/accounts", _account).Result
+            End Using
             If Response.StatusCode = HttpStatusCode.OK Then
                 Dim _Content As String = Response.Content.ReadAsStringAsync().Result
                 Dim ap As Account_Ret = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Account_Ret)(_Content)
@@ -83,6 +85,8 @@ Public Class Settings
             End If
             Return False
         Catch ex As Exception
+            ' A failed request or a failed save of the sign-in is shown, and the dialog stays open.
+            _errorMsg.Text = ex.GetBaseException().Message
             Return False
         End Try
     End Function

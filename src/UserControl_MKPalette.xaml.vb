@@ -222,9 +222,9 @@ Partial Public Class MKPalette
     End Sub
 
     Private Sub treeView_SpecDetail_SelectionChanged(sender As Object, e As ItemSelectionChangedEventArgs) Handles treeView_SpecDetail.SelectionChanged
-        ' Assumes the selection change added at least one item. If it only removed items, thisNode
-        ' is Nothing and the next line throws.
+        ' A selection change that only removed items has nothing to act on.
         Dim thisNode = CType(e.AddedItems.FirstOrDefault, NodeData_SpecDetail)
+        If thisNode Is Nothing Then Exit Sub
 
         'if an Add Keynote is selected, add to Keynote, and update ui
         If thisNode.Number = "Add Keynote" Or thisNode.Number = "Add Custom Note" Then
