@@ -68,7 +68,7 @@ Class EditKeynote
         If KeynoteNote.Text <> "" And txtKeynoteNo.Text <> "" And lblError.Visibility <> Visibility.Visible Then btnOK.IsEnabled = True
         Dim selStart As Integer = KeynoteNote.SelectionStart
         Dim selLen As Integer = KeynoteNote.SelectionLength
-        KeynoteNote.Text = CStr(SharedCode.formatCaseString(KeynoteNote.Text))
+        KeynoteNote.Text = SharedCode.formatCaseString(KeynoteNote.Text)
         KeynoteNote.SelectionStart = selStart
         KeynoteNote.SelectionLength = selLen
         KeynoteNote.ToolTip = KeynoteNote.Text
@@ -80,7 +80,7 @@ Class EditKeynote
         RemoveHandler DetailNote.TextChanged, AddressOf DetailNote_TextChanged
         Dim selStart As Integer = DetailNote.SelectionStart
         Dim selLen As Integer = DetailNote.SelectionLength
-        DetailNote.Text = CStr(SharedCode.formatCaseString(DetailNote.Text))
+        DetailNote.Text = SharedCode.formatCaseString(DetailNote.Text)
         DetailNote.SelectionStart = selStart
         DetailNote.SelectionLength = selLen
         DetailNote.ToolTip = DetailNote.Text
@@ -127,7 +127,7 @@ Class EditKeynote
         lblError2.Visibility = Visibility.Hidden
         Dim TBselStart As Integer = txtKeynoteNo.SelectionStart
         Dim TBselLen As Integer = txtKeynoteNo.SelectionLength
-        txtKeynoteNo.Text = CStr(SharedCode.formatCaseString(txtKeynoteNo.Text))
+        txtKeynoteNo.Text = SharedCode.formatCaseString(txtKeynoteNo.Text)
         txtKeynoteNo.SelectionStart = TBselStart
         txtKeynoteNo.SelectionLength = TBselLen
         If KeynoteNote.Text <> "" Then btnOK.IsEnabled = True

@@ -658,7 +658,7 @@ Public Class ExtApp
     ''' </summary>
     Public Async Sub Application_DocumentSynchronizedWithCentral(sender As Object, args As DocumentSynchronizedWithCentralEventArgs)
         Dim vmMain As VM_Main
-        Dim doc As Autodesk.Revit.DB.Document = CType(args, Autodesk.Revit.DB.Events.DocumentSynchronizedWithCentralEventArgs).Document
+        Dim doc As Autodesk.Revit.DB.Document = args.Document
 
         vmMain = SharedCode.SharedVM
 

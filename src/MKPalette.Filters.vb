@@ -738,9 +738,9 @@ Partial Public Class MKPalette
         Dim txtBlk As TextBlock = CType(sender, TextBlock)
 
 
-        If CType(txtBlk.Tag, Object).GetType = GetType(Masterkey2026Revit.NS_SpecData.Keynotes) Then
+        If txtBlk.Tag.GetType = GetType(Masterkey2026Revit.NS_SpecData.Keynotes) Then
 
-            Dim knVr As Masterkey2026Revit.NS_SpecData.Keynotes = CType(txtBlk.Tag, Object)
+            Dim knVr As Masterkey2026Revit.NS_SpecData.Keynotes = txtBlk.Tag
 
             Dim thing As Object = Me.FindResource("MyViewModelInstance")
 
@@ -754,10 +754,10 @@ Partial Public Class MKPalette
 
             End If
 
-        ElseIf CType(txtBlk.Tag, Object).GetType = GetType(Masterkey2026Revit.NS_SpecData.Keynotes_Custom) Then
+        ElseIf txtBlk.Tag.GetType = GetType(Masterkey2026Revit.NS_SpecData.Keynotes_Custom) Then
 
 
-            Dim knVr As Masterkey2026Revit.NS_SpecData.Keynotes_Custom = CType(txtBlk.Tag, Object)
+            Dim knVr As Masterkey2026Revit.NS_SpecData.Keynotes_Custom = txtBlk.Tag
 
 
             Dim thing As Object = Me.FindResource("MyViewModelInstance")

@@ -155,7 +155,7 @@ Partial Public Class MKPalette
                 Dim pmyKeynoteTable As Autodesk.Revit.DB.KeynoteTable =
                         Autodesk.Revit.DB.KeynoteTable.GetKeynoteTable(SharedUIApplication.ActiveUIDocument.Document)
                 Dim refDoc As ExternalResourceReference =
-                        CType(pmyKeynoteTable, Element).GetExternalResourceReference(ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable)
+                        pmyKeynoteTable.GetExternalResourceReference(ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable)
 
                 ' Only keynote tables loaded from a MasterKey ver 2 or ver 3 path ask for
                 ' confirmation. Any other keynote source is replaced without a prompt.
@@ -324,7 +324,7 @@ Partial Public Class MKPalette
                             ' formatCaseString gives for "Project Keynotes".
                             If itemB.pNodeNumber = "ProjectKeynote" Then
 
-                                myPNodeNumber = CStr(formatCaseString("Project Keynotes"))
+                                myPNodeNumber = formatCaseString("Project Keynotes")
                             End If
 
                             Dim x As NodeData_SpecDetail = lstAdded.Where(Function(v) v.Number = myPNodeNumber).FirstOrDefault()

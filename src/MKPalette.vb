@@ -56,8 +56,8 @@ Partial Public Class MKPalette
             Else
                 ' Only a change of document path counts as a document switch. Moving between views
                 ' of the same document changes nothing.
-                Dim arg1 = DirectCast(args.PreviousActiveView, Element).Document.PathName
-                Dim arg2 = DirectCast(args.Document, Document).PathName
+                Dim arg1 = args.PreviousActiveView.Document.PathName
+                Dim arg2 = args.Document.PathName
 
                 If arg1 <> arg2 Then
 

@@ -386,7 +386,7 @@ Public Class VM_Main
 
     Private Shared Function Fmt(text As String) As String
         If text Is Nothing Then Return ""
-        Return CStr(formatCaseString(text))
+        Return formatCaseString(text)
     End Function
 
     Private Shared Function NewNode(number As String, title As String, lineTwo As String, pNumber As String, raw As Object, style As Integer, softDeleted As Boolean, hasChildren As Boolean) As NodeData_SpecDetail
