@@ -480,7 +480,7 @@ Public Class ExtApp
     Private Sub userNotLoggedInMsg()
         Dim Noprodinfo As String = "Keynotes are disabled as your Dortedex login or password authentication is incorrect." + vbCrLf + vbCrLf + "To enable this function again enter the correct email and password in the MasterKey settings. If this issue continues either update to a new password on vendor.example or ask your administrator to check your account has not been locked or your MasterKey privileges changed."
 
-        Dim dialogfeedback As System.Windows.Forms.DialogResult = System.Windows.Forms.MessageBox.Show(Noprodinfo, "MasterKey Status.", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
+        System.Windows.Forms.MessageBox.Show(Noprodinfo, "MasterKey Status.", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
     End Sub
 
     ' handle documents openend

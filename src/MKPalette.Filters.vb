@@ -545,8 +545,6 @@ Partial Public Class MKPalette
 
                 ElseIf nodeInfo.MkRawNodeData.GetType = GetType(Masterkey2026Revit.NS_SpecData.Keynotes) Then
                     'Keynote
-                    Dim kn As Masterkey2026Revit.NS_SpecData.Keynotes = nodeInfo.MkRawNodeData
-
                     ' A soft-deleted keynote can only be reinstated. A live one can be edited or
                     ' deleted but not reinstated.
                     If nodeInfo.IsSoftDeleted Then
@@ -565,8 +563,6 @@ Partial Public Class MKPalette
                 ElseIf nodeInfo.MkRawNodeData.GetType = GetType(Masterkey2026Revit.NS_SpecData.Keynotes_Custom) Then
                     'Custom keynote
 
-
-                    Dim kn As Masterkey2026Revit.NS_SpecData.Keynotes_Custom = nodeInfo.MkRawNodeData
 
                     If nodeInfo.IsSoftDeleted Then
 

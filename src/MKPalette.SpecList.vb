@@ -73,8 +73,6 @@ Partial Public Class MKPalette
             Next
 
             'Shared 
-            Dim mylst As List(Of String) = New List(Of String)
-
             ' Shared lists only External specs that are still Editing, grouped by practice and
             ' then by project.
             Dim myGroupedList01S As IEnumerable(Of IGrouping(Of String, NS_SpecSummary.SpecData)) = myViewModel.Mk_SpecSummary.data.specData.Where(Function(x) x.spectype = "External" AndAlso x.specStatus = "Editing").OrderBy(Function(v) v.practiceName).GroupBy(Function(v) v.practiceName)

@@ -164,8 +164,7 @@ Partial Public Class MKPalette
                     ' initialise the control with a default environment instead of this folder.
                     Await webview1.EnsureCoreWebView2Async(env)
 
-                    Dim uri = New Uri("http://products.example/mobile2")
-                    webview1.Source = uri
+                    webview1.Source = New Uri("http://products.example/mobile2")
                     webview1.CoreWebView2.Settings.AreDevToolsEnabled = False
                     _webBrowserInitialized = True
                 End If
@@ -182,8 +181,7 @@ Partial Public Class MKPalette
                     Dim env = Await CoreWebView2Environment.CreateAsync(Nothing, Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\Dortedex\MK3\webView2Data", Nothing)
                     Await webview2.EnsureCoreWebView2Async(env)
 
-                    Dim uri = New Uri("https://schema.example/schema-browser/nze")
-                    webview2.Source = uri
+                    webview2.Source = New Uri("https://schema.example/schema-browser/nze")
                     webview2.CoreWebView2.Settings.AreDevToolsEnabled = False
                     Dim script = "document.documentElement.style.overflow = 'hidden';"
                     ' The script runs once the page has loaded, not on the blank document before it.

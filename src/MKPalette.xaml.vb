@@ -140,8 +140,6 @@ Partial Public Class MKPalette
         If SharedCode.darkThemeFailed = False Then
             Try
 
-                Dim t = UIThemeManager.CurrentTheme
-
                 If UIThemeManager.CurrentTheme = 1 Then
 
                     SharedCode.SharedVM.RevitDarkMode = False

@@ -294,7 +294,6 @@ Partial Public Class MKPalette
         Dim saveFileDialog1 As New SaveFileDialog With {.Filter = "Txt Files (*.txt)|*.txt", .Title = "Select Path and name to Export Keynote File."}
         Dim oPath As Boolean = saveFileDialog1.ShowDialog()
         Dim pPath As String = Nothing
-        Dim oFileName As String = Nothing
         If oPath Then
             pPath = saveFileDialog1.FileName
             'if all else fails set extension to default
@@ -360,7 +359,7 @@ Partial Public Class MKPalette
         Next
 
         sw.Close()
-        Dim rtn = System.Windows.Forms.MessageBox.Show("Exported Keynotes to:" + vbCrLf + vbCrLf + pPath, "Export Keynotes", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
+        System.Windows.Forms.MessageBox.Show("Exported Keynotes to:" + vbCrLf + vbCrLf + pPath, "Export Keynotes", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
     End Sub
 
 
@@ -388,7 +387,6 @@ Partial Public Class MKPalette
         Dim saveFileDialog1 As New SaveFileDialog With {.Filter = "Excel Files (*.xls)|*.xls", .Title = "Select Path and name to Export Keynote File."}
         Dim oPath As Boolean = saveFileDialog1.ShowDialog()
         Dim pPath As String = Nothing
-        Dim oFileName As String = Nothing
         If oPath Then
             pPath = saveFileDialog1.FileName
             'if all else fails set extension to default
@@ -449,7 +447,7 @@ Partial Public Class MKPalette
         Next
 
         sw.Close()
-        Dim rtn = System.Windows.Forms.MessageBox.Show("Exported Keynotes to:" + vbCrLf + vbCrLf + pPath, "Export Keynotes", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
+        System.Windows.Forms.MessageBox.Show("Exported Keynotes to:" + vbCrLf + vbCrLf + pPath, "Export Keynotes", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
     End Sub
 
     Private Sub BarButtonItem_ItemClick_4(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs)
