@@ -529,9 +529,9 @@ Public Class ExtApp
                 'ES Loading dialog
                 Try
                     If args.DialogId.StartsWith("TaskDialog_External_Resource_Missing_Addins") Then
-                        Dim avc As Boolean = args.OverrideResult(1)
+                        Dim overridden As Boolean = args.OverrideResult(TaskDialogResult.Ok)
 
-                        SharedCode.Logger("Dialog was closed => " + avc.ToString)
+                        SharedCode.Logger("Dialog was closed => " + overridden.ToString)
 
                     End If
                 Catch ex As Exception
@@ -543,9 +543,9 @@ Public Class ExtApp
                 Try
                     If args.DialogId.StartsWith("TaskDialog_Update_Resource") Then
 
-                        Dim avc As Boolean = args.OverrideResult(1001)
+                        Dim overridden As Boolean = args.OverrideResult(TaskDialogResult.CommandLink1)
 
-                        SharedCode.Logger("Dialog TaskDialog_Update_Resource was closed => " + avc.ToString)
+                        SharedCode.Logger("Dialog TaskDialog_Update_Resource was closed => " + overridden.ToString)
 
                     End If
                 Catch ex As Exception
@@ -562,9 +562,9 @@ Public Class ExtApp
                         ' in progress. When Revit opens it in any other way, the user still sees
                         ' it.
                         If SharedCode.isKeynoteBeingDropped = True Then
-                            Dim avc As Boolean = args.OverrideResult(2)
+                            Dim overridden As Boolean = args.OverrideResult(TaskDialogResult.Cancel)
 
-                            SharedCode.Logger("Dialog_Revit_KeynoteData => " + avc.ToString)
+                            SharedCode.Logger("Dialog_Revit_KeynoteData => " + overridden.ToString)
                         End If
 
                     End If
@@ -576,9 +576,9 @@ Public Class ExtApp
                 'Revit File Schema Conflict
                 Try
                     If args.DialogId.StartsWith("TaskDialog_Schema_Conflict") Then
-                        Dim avc As Boolean = args.OverrideResult(1002)
+                        Dim overridden As Boolean = args.OverrideResult(TaskDialogResult.CommandLink2)
 
-                        SharedCode.Logger("TaskDialog_Schema_Conflict was closed => " + avc.ToString)
+                        SharedCode.Logger("TaskDialog_Schema_Conflict was closed => " + overridden.ToString)
 
                     End If
                 Catch ex As Exception

@@ -459,6 +459,8 @@ Namespace Autodesk.Revit.UI
         Yes = 6
         No = 7
         Close = 8
+        CommandLink1 = 1001
+        CommandLink2 = 1002
     End Enum
 
     Public Enum TaskDialogIcon
