@@ -14,22 +14,22 @@ Public Class FontColorConverterSpecDetail
     ''' black.
     ''' </summary>
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
-        ' Ensure the value is an integer (boolValue)
-        Dim boolValue As Integer = CType(value, Integer) 'DetailNote
+        ' Ensure the value is an integer
+        Dim intValue As Integer = CType(value, Integer) 'DetailNote
 
-        ' Convert boolValues to Integers
+        ' Codes
         ' 0 = Master Lib (Text = Black, Excel = Blue)
         ' 1 = Project Lib (Text = Black, Excel = Blue)
         ' 2 = Current Project (Text = Black, Excel = Black)
         ' 3 = Revit Detail Note (Text = Blue, Excel = Blue)
 
 
-        ' Return type based on boolean value
-        If boolValue = 3 Then : Return Brushes.Blue
-        ElseIf boolValue = 4 Then : Return Brushes.Blue
-        ElseIf boolValue = 5 Then : Return Brushes.DarkGray
-        ElseIf boolValue = 6 Then : Return New SolidColorBrush(ColorConverter.ConvertFromString("#FFFC973D"))
-        ElseIf boolValue = 7 Then : Return New SolidColorBrush(ColorConverter.ConvertFromString("#FFFC973D"))
+        ' Return type based on the code
+        If intValue = 3 Then : Return Brushes.Blue
+        ElseIf intValue = 4 Then : Return Brushes.Blue
+        ElseIf intValue = 5 Then : Return Brushes.DarkGray
+        ElseIf intValue = 6 Then : Return New SolidColorBrush(ColorConverter.ConvertFromString("#FFFC973D"))
+        ElseIf intValue = 7 Then : Return New SolidColorBrush(ColorConverter.ConvertFromString("#FFFC973D"))
         Else : Return Brushes.Black
         End If
 

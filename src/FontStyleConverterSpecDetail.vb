@@ -14,17 +14,17 @@ Public Class FontStyleConverterSpecDetail
     ''' </summary>
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
         ' Ensure the value is an integer
-        Dim boolValue As Integer = CType(value, Integer)
+        Dim intValue As Integer = CType(value, Integer)
 
-        ' Convert boolValues to Integers
+        ' Codes
         ' 0 = Master Lib (Text = Black, Excel = Blue)
         ' 1 = Project Lib (Text = Black, Excel = Blue)
         ' 2 = Current Project (Text = Black, Excel = Black)
         ' 3 = Revit Detail Note (Text = Blue, Excel = Blue)
 
 
-        ' Return type based on boolean value
-        If boolValue = 4 Then : Return FontStyles.Italic 'Code Replacement
+        ' Return type based on the code
+        If intValue = 4 Then : Return FontStyles.Italic 'Code Replacement
         Else : Return FontStyles.Normal
         End If
 

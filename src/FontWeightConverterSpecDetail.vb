@@ -14,18 +14,18 @@ Public Class FontWeightConverterSpecDetail
     ''' </summary>
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
         ' Ensure the value is an integer
-        Dim boolValue As Integer = CType(value, Integer)
+        Dim intValue As Integer = CType(value, Integer)
 
-        ' Convert boolValues to Integers
+        ' Codes
         ' 0 = Master Lib (Text = Black, Excel = Blue)
         ' 1 = Project Lib (Text = Black, Excel = Blue)
         ' 2 = Developer Only (Text = Black, Excel = Black)
         ' 3 = Developer Revit Detail Note (Text = Blue, Excel = Blue)
 
 
-        ' Return type based on boolean value
-        If boolValue = 1 Then : Return FontWeights.Regular 'Revit Detail Note
-        ElseIf boolValue = 2 Then : Return FontWeights.DemiBold ' Excluded
+        ' Return type based on the code
+        If intValue = 1 Then : Return FontWeights.Regular 'Revit Detail Note
+        ElseIf intValue = 2 Then : Return FontWeights.DemiBold ' Excluded
         Else : Return FontWeights.Regular
         End If
 
