@@ -106,7 +106,7 @@ Public Class ExtApp
             AddHandler uiApp.ControlledApplication.ApplicationInitialized, AddressOf appIni
             AddHandler uiApp.ControlledApplication.DocumentSynchronizedWithCentral, AddressOf Application_DocumentSynchronizedWithCentral
             AddHandler uiApp.DialogBoxShowing, AddressOf AppDialogShowing
-            AddHandler uiApp.Idling, AddressOf revitidol
+            AddHandler uiApp.Idling, AddressOf revitIdle
             AddHandler uiApp.ControlledApplication.FamilyLoadedIntoDocument, AddressOf Application_FamilyLoadedIntoDocument
 
             SharedCode.Logger("Finshed StartUp")
@@ -153,7 +153,7 @@ Public Class ExtApp
     ''' isKeynoteBeingDropped, so Dialog_Revit_KeynoteData is auto-answered only between a drop and
     ''' the next processed idle.
     ''' </summary>
-    Private Sub revitidol(ByVal sender As Object, ByVal e As IdlingEventArgs)
+    Private Sub revitIdle(ByVal sender As Object, ByVal e As IdlingEventArgs)
         If ProcessedIdle = True Then
             Try
                 isKeynoteBeingDropped = False
@@ -408,9 +408,9 @@ Public Class ExtApp
                 Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) + "\Dortedex\MK3")
             End If
 
-            Dim ffn = New AssemblyName(args.Name).Name
+            Dim simpleName = New AssemblyName(args.Name).Name
 
-            Dim libp As String = "C:\Program Files\Dortedex\MasterKeyV4\2026\Support\" & ffn & ".dll"
+            Dim libp As String = "C:\Program Files\Dortedex\MasterKeyV4\2026\Support\" & simpleName & ".dll"
 
             If File.Exists(libp) Then
                 Return Assembly.LoadFrom(libp)
@@ -615,7 +615,7 @@ Public Class ExtApp
 
         Dim d_info As DirectoryInfo = New DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\MasterKey\Journals")
 
-        Dim jf As List(Of String) = New List(Of String)
+        Dim oldJournals As List(Of String) = New List(Of String)
 
         For Each d_file As FileInfo In d_info.GetFiles()
             Dim fileName As String = IO.Path.GetFileName(d_file.FullName)
@@ -625,13 +625,13 @@ Public Class ExtApp
             Dim dayCal As Integer
 
             If Integer.TryParse(fileName, dayCal) AndAlso dayCal < d_day Then
-                jf.Add(d_file.FullName)
+                oldJournals.Add(d_file.FullName)
             End If
 
         Next
 
         Try
-            For Each el As String In jf
+            For Each el As String In oldJournals
                 IO.File.Delete(el)
             Next
         Catch ex As Exception

@@ -232,14 +232,14 @@ Public Class ExtEvent_ReloadSpec
 
             Logger("Keynote Table version before Reload = " & myExternalFileReference.Version.ToString)
 
-            Dim ss As ExternalResourceLoadStatus
+            Dim loadStatus As ExternalResourceLoadStatus
             ' A reload that throws leaves the Using with the transaction started, and disposing
             ' rolls it back.
             Using t As Transaction = New Transaction(doc, "Reload")
                 t.Start()
-                ss = keyTable.Reload(LoadInfo)
+                loadStatus = keyTable.Reload(LoadInfo)
 
-                If ss = ExternalResourceLoadStatus.Failure Then
+                If loadStatus = ExternalResourceLoadStatus.Failure Then
                     t.RollBack()
                 Else
                     t.Commit()
@@ -256,7 +256,7 @@ Public Class ExtEvent_ReloadSpec
 
             End Try
 
-            Logger("Reload was???? => " & ss.ToString)
+            Logger("Reload was???? => " & loadStatus.ToString)
 
             MSG = LoadInfo.GetFailureMessages
 

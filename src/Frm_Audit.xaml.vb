@@ -63,10 +63,10 @@ Public Class Frm_Audit
             If viewModel IsNot Nothing Then
                 Dim auditViewModel As VM_Audit = TryCast(viewModel, VM_Audit)
                 If auditViewModel IsNot Nothing Then
-                    Dim yy As VM_Audit = Me.dataGrid.DataContext
+                    Dim gridViewModel As VM_Audit = Me.dataGrid.DataContext
                     ' ToList takes a snapshot, so removing rows inside the loop does not change
                     ' the sequence being enumerated.
-                    Dim modifiedItems = yy.ElementAssignments.Where(Function(x) x.Modified = True).ToList
+                    Dim modifiedItems = gridViewModel.ElementAssignments.Where(Function(x) x.Modified = True).ToList
 
                     For Each item As Audit_UnassignedElements In modifiedItems
                         If item.ExistingKeynote = item.NewAssignedKeynote Then
@@ -104,7 +104,7 @@ Public Class Frm_Audit
                         End If
                         ' Every processed row leaves the grid, including rows whose keynote was
                         ' unchanged; a row whose write failed stays.
-                        yy.ElementAssignments.Remove(item)
+                        gridViewModel.ElementAssignments.Remove(item)
                     Next
                 End If
             End If

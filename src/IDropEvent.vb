@@ -6,7 +6,7 @@ Public Class IDropEvent : Implements IDropHandler
     Public editMode As Boolean = False
     Public ShortKeynoteMode As Boolean = False
     Public LongKeyNoteMode As Boolean = False
-    Private processIdol As Boolean = False
+    Private processIdle As Boolean = False
     Public doc As UIDocument = Nothing
 
     ''' <summary>

@@ -56,10 +56,10 @@ Partial Public Class MKPalette
             Else
                 ' Only a change of document path counts as a document switch. Moving between views
                 ' of the same document changes nothing.
-                Dim arg1 = args.PreviousActiveView.Document.PathName
-                Dim arg2 = args.Document.PathName
+                Dim previousPath = args.PreviousActiveView.Document.PathName
+                Dim currentPath = args.Document.PathName
 
-                If arg1 <> arg2 Then
+                If previousPath <> currentPath Then
 
 
                     ' Runs before SelectedSpecGUID is reassigned below, so the snap file is

@@ -81,7 +81,7 @@ Partial Public Class MKPalette
             AddHandler SharedCode.SharedUIApplication.ViewActivated, AddressOf Application_ViewActivated
             AddHandler SharedCode.SharedUIApplication.Application.DocumentOpened, AddressOf Application_DocumentOpened
             AddHandler SharedCode.SharedUIApplication.Application.DocumentClosing, AddressOf Application_DocumentClosing
-            AddHandler SharedCode.SharedUIApplication.Idling, AddressOf revitidol
+            AddHandler SharedCode.SharedUIApplication.Idling, AddressOf revitIdle
 
 
             Dim myData As Object = FindResource("MyViewModelInstance")
@@ -244,7 +244,7 @@ Partial Public Class MKPalette
     End Sub
 
 
-    Private Sub revitidol(sender As Object, ByVal e As Autodesk.Revit.UI.Events.IdlingEventArgs)
+    Private Sub revitIdle(sender As Object, ByVal e As Autodesk.Revit.UI.Events.IdlingEventArgs)
 
         If SharedCode.ProcessedIdle Then
             Try
@@ -288,12 +288,12 @@ Partial Public Class MKPalette
                 Dim theText = IO.File.ReadAllText(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\" & "Masterkey\activationR3.txt")
                 Dim splitUp() As String = Split(theText, "|##|")
                 Dim encryptDecrypt As New EncryptStr("MasterKey")
-                Dim userLoguin As New UsersLoginInfo With {.username = encryptDecrypt.DecryptData(splitUp(1)), .password = encryptDecrypt.DecryptData(splitUp(2)), .sessionKey = encryptDecrypt.DecryptData(splitUp(3))}
+                Dim userLogin As New UsersLoginInfo With {.username = encryptDecrypt.DecryptData(splitUp(1)), .password = encryptDecrypt.DecryptData(splitUp(2)), .sessionKey = encryptDecrypt.DecryptData(splitUp(3))}
 
 
-                If userLoguin.sessionKey <> "" Then
+                If userLogin.sessionKey <> "" Then
                     Using client = New System.Net.Http.HttpClient
-                        client.DefaultRequestHeaders.Add("sessionKey", userLoguin.sessionKey)
+                        client.DefaultRequestHeaders.Add("sessionKey", userLogin.sessionKey)
                         Dim apiResponse = client.GetAsync(SharedCode.mkAPIAddress & "/mk3/mk-version/get-current-mk-version-message" & "?versionKey=" & "YOUR_VERSION_KEY").Result
 
                         If apiResponse.StatusCode = Net.HttpStatusCode.OK Then
@@ -306,13 +306,13 @@ Partial Public Class MKPalette
                                     Dim viewModel As VM_Main = TryCast(myData, VM_Main)
                                     If viewModel IsNot Nothing Then
                                         SharedCode.SharedVM = viewModel
-                                        viewModel.Mk_Credentials.SessionToken = userLoguin.sessionKey
-                                        viewModel.Mk_Credentials.UserEmail = userLoguin.username
-                                        viewModel.Mk_Credentials.UserPassword = userLoguin.password
+                                        viewModel.Mk_Credentials.SessionToken = userLogin.sessionKey
+                                        viewModel.Mk_Credentials.UserEmail = userLogin.username
+                                        viewModel.Mk_Credentials.UserPassword = userLogin.password
                                         viewModel.LoggedIn = True
                                         viewModel.SelectedTabIndex = 1
-                                        connect2SignalRHub(userLoguin.sessionKey)
-                                        SharedCode.LoggedInDomainEmail = userLoguin.username
+                                        connect2SignalRHub(userLogin.sessionKey)
+                                        SharedCode.LoggedInDomainEmail = userLogin.username
                                     End If
                                 End If
                             Else

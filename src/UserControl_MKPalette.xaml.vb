@@ -493,8 +493,8 @@ Partial Public Class MKPalette
     ''' </summary>
     Private Sub treeViewNZBC_MouseDoubleClick(sender As Object, e As MouseButtonEventArgs)
         Try
-            Dim threeViewNzbc = CType(sender, Syncfusion.UI.Xaml.TreeView.SfTreeView)
-            Dim thisNode = CType(threeViewNzbc.SelectedItem, NodeData_NZStandards)
+            Dim nzbcTree = CType(sender, Syncfusion.UI.Xaml.TreeView.SfTreeView)
+            Dim thisNode = CType(nzbcTree.SelectedItem, NodeData_NZStandards)
             If thisNode.Url IsNot Nothing Then
                 SharedCode.RunProcess(thisNode.Url)
             Else

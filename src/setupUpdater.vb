@@ -17,9 +17,9 @@ Module setupUpdater
             UpdaterRegistry.SetIsUpdaterOptional(updaterId, True)
 
             'add triggers
-            Dim filterMultiCategoryTag As ElementCategoryFilter = New ElementCategoryFilter(BuiltInCategory.OST_KeynoteTags)
+            Dim keynoteTagFilter As ElementCategoryFilter = New ElementCategoryFilter(BuiltInCategory.OST_KeynoteTags)
             ' Only additions trigger it; edits to existing tags don't.
-            UpdaterRegistry.AddTrigger(updaterId, filterMultiCategoryTag, Element.GetChangeTypeElementAddition)
+            UpdaterRegistry.AddTrigger(updaterId, keynoteTagFilter, Element.GetChangeTypeElementAddition)
         Catch ex As Exception
             SharedCode.Logger(ex.Message.ToString + ex.StackTrace.ToString)
         End Try

@@ -45,7 +45,7 @@ Public Class StartTests
         Dim uiApp = NewSession()
         Dim ext As New ExtApp()
         AddHandler uiApp.DialogBoxShowing, Handler(Of DialogBoxShowingEventArgs)(ext, "AppDialogShowing")
-        AddHandler uiApp.Idling, Handler(Of IdlingEventArgs)(ext, "revitidol")
+        AddHandler uiApp.Idling, Handler(Of IdlingEventArgs)(ext, "revitIdle")
 
         Assert.Equal(0, uiApp.RaiseDialogBoxShowing("Dialog_Revit_KeynoteData"))
         Assert.Equal(1001, uiApp.RaiseDialogBoxShowing("TaskDialog_Update_Resource"))
