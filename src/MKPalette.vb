@@ -97,15 +97,15 @@ Partial Public Class MKPalette
 
             ' The cache is keyed by project GUID plus ".json". No cache entry means
             ' data must come from the server.
-            Dim mydjson As String = readFromCache(res.ProjectGUID & ".json")
-            If mydjson IsNot Nothing Then
+            Dim cachedJson As String = readFromCache(res.ProjectGUID & ".json")
+            If cachedJson IsNot Nothing Then
 
-                Dim fullResponse = JsonConvert.DeserializeObject(Of NS_SpecData.SpecDataRoot)(mydjson)
+                Dim fullResponse = JsonConvert.DeserializeObject(Of NS_SpecData.SpecDataRoot)(cachedJson)
 
                 'First check version against loaded cached data
                 Using _client As New HttpClient()
                     _client.DefaultRequestHeaders.Add("sessionKey", SharedVM.Mk_Credentials.SessionToken)
-                    Dim jsonn As NS_SpecLastUpdated.SpecLastUpdated = Await _client.GetFromJsonAsync(Of NS_SpecLastUpdated.SpecLastUpdated)(
+                    Dim lastUpdated As NS_SpecLastUpdated.SpecLastUpdated = Await _client.GetFromJsonAsync(Of NS_SpecLastUpdated.SpecLastUpdated)(
                                     mkAPIAddress & "/mk3/specs-last-updated/" & res.ProjectGUID & "?versionKey=YOUR_VERSION_KEY"
                                     )
 
@@ -113,7 +113,7 @@ Partial Public Class MKPalette
                     ' the cache, whether the server copy is newer or older.
                     ' SpecGUIDHasChanged is set in every branch; only UseCache depends
                     ' on the check.
-                    If jsonn.data.dateUpdated.ToString <> fullResponse.data.specData.specification.dateUpdated.ToString Then
+                    If lastUpdated.data.dateUpdated.ToString <> fullResponse.data.specData.specification.dateUpdated.ToString Then
                         myVM_VM.UseCache = False
                         SpecGUIDHasChanged = True
                     Else
@@ -248,27 +248,27 @@ Partial Public Class MKPalette
 
                         Using _client As New HttpClient()
                             _client.DefaultRequestHeaders.Add("sessionKey", myVM_VM.Mk_Credentials.SessionToken)
-                            Dim mySAPI As NS_SpecSummary.SpecSummary = Nothing
+                            Dim specSummary As NS_SpecSummary.SpecSummary = Nothing
                             Try
-                                mySAPI = Await _client.GetFromJsonAsync(Of NS_SpecSummary.SpecSummary)(
+                                specSummary = Await _client.GetFromJsonAsync(Of NS_SpecSummary.SpecSummary)(
                                                     mkAPIAddress & "/mk3/specs-summary?versionKey=" & myVM_VM.Mk_Credentials.VersionKey
                                                     )
                             Catch ex As Exception
 
                             End Try
 
-                            If mySAPI Is Nothing Then
+                            If specSummary Is Nothing Then
                                 'need to loop until not nothing
                                 Dim i As Integer = 0
                                 ' One first attempt plus up to 5 retries one second apart, so at
                                 ' most 6 requests and about 5 seconds of waiting. Request
                                 ' exceptions are swallowed so the loop keeps going.
-                                While mySAPI Is Nothing AndAlso i < 5 '5 attempts
+                                While specSummary Is Nothing AndAlso i < 5 '5 attempts
                                     Await Task.Delay(1000)
                                     Using _client2 As New HttpClient()
                                         _client2.DefaultRequestHeaders.Add("sessionKey", myVM_VM.Mk_Credentials.SessionToken)
                                         Try
-                                            mySAPI = Await _client2.GetFromJsonAsync(Of NS_SpecSummary.SpecSummary)(
+                                            specSummary = Await _client2.GetFromJsonAsync(Of NS_SpecSummary.SpecSummary)(
                                                         mkAPIAddress & "/mk3/specs-summary?versionKey=" & myVM_VM.Mk_Credentials.VersionKey
                                                         )
                                         Catch ex As Exception
@@ -283,15 +283,15 @@ Partial Public Class MKPalette
                             ' Any state other than "1" is treated as an expired session and logs
                             ' the user out. With no answer at all the list is fetched again when
                             ' tab 1 opens.
-                            If mySAPI Is Nothing Then
-                            ElseIf mySAPI.state = "1" Then
-                                myVM_VM.Mk_SpecSummary = mySAPI
-                                myVM_VM.Mk_Credentials.KeynoteDisplayPrefID = mySAPI.data.keynoteDisplayPrefID
-                                myVM_VM.Mk_Credentials.KeynoteDisplayExceptions = mySAPI.data.keynoteDisplayExceptions
+                            If specSummary Is Nothing Then
+                            ElseIf specSummary.state = "1" Then
+                                myVM_VM.Mk_SpecSummary = specSummary
+                                myVM_VM.Mk_Credentials.KeynoteDisplayPrefID = specSummary.data.keynoteDisplayPrefID
+                                myVM_VM.Mk_Credentials.KeynoteDisplayExceptions = specSummary.data.keynoteDisplayExceptions
                                 Call populateCompanySpecTree(myVM_VM)
                             Else
                                 myVM_VM.LoggedIn = False 'force user to logout because the session expired
-                                myVM_VM.Mk_Credentials.Message = mySAPI.message.title & vbCrLf & vbCrLf & mySAPI.message.desc
+                                myVM_VM.Mk_Credentials.Message = specSummary.message.title & vbCrLf & vbCrLf & specSummary.message.desc
                                 myVM_VM.SelectedTabIndex = 0 'redirect to login tab
                                 Exit Sub
                             End If
@@ -301,25 +301,25 @@ Partial Public Class MKPalette
 
                         myVM_VM.SelectedSpecGUID = res.ProjectGUID
 
-                        Dim mydjson As String = readFromCache(res.ProjectGUID & ".json")
-                        If mydjson IsNot Nothing Then
+                        Dim cachedJson As String = readFromCache(res.ProjectGUID & ".json")
+                        If cachedJson IsNot Nothing Then
 
-                            Dim fullResponse = JsonConvert.DeserializeObject(Of NS_SpecData.SpecDataRoot)(mydjson)
+                            Dim fullResponse = JsonConvert.DeserializeObject(Of NS_SpecData.SpecDataRoot)(cachedJson)
 
                             'First check version against loaded cached data
                             Using _client As New HttpClient()
                                 _client.DefaultRequestHeaders.Add("sessionKey", SharedVM.Mk_Credentials.SessionToken)
-                                Dim jsonn As NS_SpecLastUpdated.SpecLastUpdated = Nothing
+                                Dim lastUpdated As NS_SpecLastUpdated.SpecLastUpdated = Nothing
                                 ' A failed request, such as an error status, discards the cache.
                                 Try
-                                    jsonn = Await _client.GetFromJsonAsync(Of NS_SpecLastUpdated.SpecLastUpdated)(
+                                    lastUpdated = Await _client.GetFromJsonAsync(Of NS_SpecLastUpdated.SpecLastUpdated)(
                                             mkAPIAddress & "/mk3/specs-last-updated/" & res.ProjectGUID & "?versionKey=YOUR_VERSION_KEY"
                                             )
                                 Catch ex As Exception
 
                                 End Try
 
-                                If jsonn Is Nothing OrElse jsonn.data.dateUpdated.ToString <> fullResponse.data.specData.specification.dateUpdated.ToString Then
+                                If lastUpdated Is Nothing OrElse lastUpdated.data.dateUpdated.ToString <> fullResponse.data.specData.specification.dateUpdated.ToString Then
                                     myVM_VM.UseCache = False
                                     SpecGUIDHasChanged = True
                                 Else
