@@ -78,10 +78,10 @@ Partial Public Class MKPalette
 
         Try
 
-            Dim thing As Object = Me.FindResource("MyViewModelInstance")
+            Dim myResource As Object = Me.FindResource("MyViewModelInstance")
 
-            If thing IsNot Nothing Then
-                Dim myViewModel As VM_Main = TryCast(thing, VM_Main)
+            If myResource IsNot Nothing Then
+                Dim myViewModel As VM_Main = TryCast(myResource, VM_Main)
 
 
                 ' The snapshot is taken only the first time, from whatever the tree shows then.
@@ -237,10 +237,10 @@ Partial Public Class MKPalette
         Catch ex As Exception
             ' On any failure the unfiltered snapshot is shown, when one exists, rather than a
             ' half-built tree.
-            Dim thing As Object = Me.FindResource("MyViewModelInstance")
+            Dim myResource As Object = Me.FindResource("MyViewModelInstance")
 
-            If thing IsNot Nothing Then
-                Dim myViewModel As VM_Main = TryCast(thing, VM_Main)
+            If myResource IsNot Nothing Then
+                Dim myViewModel As VM_Main = TryCast(myResource, VM_Main)
 
                 If myViewModel.MkNodeInfo_SpecSummaryUnFiltered IsNot Nothing Then
 
@@ -528,10 +528,10 @@ Partial Public Class MKPalette
             _rmcNode = e.MenuInfo.Node
 
 
-            Dim thing As Object = Me.FindResource("MyViewModelInstance")
+            Dim myResource As Object = Me.FindResource("MyViewModelInstance")
 
-            If thing IsNot Nothing Then
-                Dim myViewModel As VM_Main = TryCast(thing, VM_Main)
+            If myResource IsNot Nothing Then
+                Dim myViewModel As VM_Main = TryCast(myResource, VM_Main)
 
                 ' GetType equality is exact, so subclasses of these types fall through to the
                 ' cancelling Else.
@@ -590,10 +590,10 @@ Partial Public Class MKPalette
 
     Private Sub Btn_Link_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs)
 
-        Dim thing As Object = Me.FindResource("MyViewModelInstance")
+        Dim myResource As Object = Me.FindResource("MyViewModelInstance")
 
-        If thing IsNot Nothing Then
-            Dim myViewModel As VM_Main = TryCast(thing, VM_Main)
+        If myResource IsNot Nothing Then
+            Dim myViewModel As VM_Main = TryCast(myResource, VM_Main)
             myViewModel.IsUpToDate = False
         End If
 
@@ -689,10 +689,10 @@ Partial Public Class MKPalette
     End Sub
     Private Sub BarButtonItem_ItemClick(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs)
 
-        Dim thing As Object = Me.FindResource("MyViewModelInstance")
+        Dim myResource As Object = Me.FindResource("MyViewModelInstance")
 
-        If thing IsNot Nothing Then
-            Dim myViewModel As VM_Main = TryCast(thing, VM_Main)
+        If myResource IsNot Nothing Then
+            Dim myViewModel As VM_Main = TryCast(myResource, VM_Main)
 
             myViewModel.UserSelectedKNType = "Element"
 
@@ -702,10 +702,10 @@ Partial Public Class MKPalette
 
     Private Sub BarButtonItem_ItemClick_1(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs)
 
-        Dim thing As Object = Me.FindResource("MyViewModelInstance")
+        Dim myResource As Object = Me.FindResource("MyViewModelInstance")
 
-        If thing IsNot Nothing Then
-            Dim myViewModel As VM_Main = TryCast(thing, VM_Main)
+        If myResource IsNot Nothing Then
+            Dim myViewModel As VM_Main = TryCast(myResource, VM_Main)
 
             myViewModel.UserSelectedKNType = "Material"
 
@@ -715,10 +715,10 @@ Partial Public Class MKPalette
 
     Private Sub BarButtonItem_ItemClick_2(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs)
 
-        Dim thing As Object = Me.FindResource("MyViewModelInstance")
+        Dim myResource As Object = Me.FindResource("MyViewModelInstance")
 
-        If thing IsNot Nothing Then
-            Dim myViewModel As VM_Main = TryCast(thing, VM_Main)
+        If myResource IsNot Nothing Then
+            Dim myViewModel As VM_Main = TryCast(myResource, VM_Main)
 
             myViewModel.UserSelectedKNType = "User"
 
@@ -738,10 +738,10 @@ Partial Public Class MKPalette
 
             Dim knVr As Masterkey2026Revit.NS_SpecData.Keynotes = txtBlk.Tag
 
-            Dim thing As Object = Me.FindResource("MyViewModelInstance")
+            Dim myResource As Object = Me.FindResource("MyViewModelInstance")
 
-            If thing IsNot Nothing Then
-                Dim myViewModel As VM_Main = TryCast(thing, VM_Main)
+            If myResource IsNot Nothing Then
+                Dim myViewModel As VM_Main = TryCast(myResource, VM_Main)
                 ' A standard keynote is located in the tree by keynoteID_Dortedex before editing.
                 Dim varNode As TreeViewNode = findKeynoteNodeinTreeView(knVr.keynoteID_Dortedex, False)
 
@@ -756,10 +756,10 @@ Partial Public Class MKPalette
             Dim knVr As Masterkey2026Revit.NS_SpecData.Keynotes_Custom = txtBlk.Tag
 
 
-            Dim thing As Object = Me.FindResource("MyViewModelInstance")
+            Dim myResource As Object = Me.FindResource("MyViewModelInstance")
 
-            If thing IsNot Nothing Then
-                Dim myViewModel As VM_Main = TryCast(thing, VM_Main)
+            If myResource IsNot Nothing Then
+                Dim myViewModel As VM_Main = TryCast(myResource, VM_Main)
 
 
                 ' The custom path passes Nothing as the node and True as the last argument.

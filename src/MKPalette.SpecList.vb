@@ -141,8 +141,6 @@ Partial Public Class MKPalette
 
                 If myResource Is Nothing Then Return
 
-                Dim oVM As VM_Main = TryCast(myResource, VM_Main)
-
                 ' A failed permission check returns before any selection or keynote state is
                 ' touched.
                 If doYouHavePermissiontoEditPInfo() = False Then Return

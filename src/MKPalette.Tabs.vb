@@ -39,10 +39,10 @@ Partial Public Class MKPalette
                 ' collapsed.
                 mk_Tabs.Margin = New Thickness(10, 32, 10, 84)
 
-                Dim vm1 As Object = FindResource("MyViewModelInstance")
-                If vm1 IsNot Nothing Then
+                Dim myResource As Object = FindResource("MyViewModelInstance")
+                If myResource IsNot Nothing Then
                     Dim vm As VM_Main
-                    vm = TryCast(vm1, VM_Main)
+                    vm = TryCast(myResource, VM_Main)
                     If vm IsNot Nothing Then
                         Await loadSpecList(vm)
                     End If
@@ -54,10 +54,10 @@ Partial Public Class MKPalette
                 ' tab, only the label and sync status are refreshed.
                 If e.OldSelectedIndex = 1 Or e.OldSelectedIndex = 0 Then
 
-                    Dim vm1 As Object = FindResource("MyViewModelInstance")
-                    If vm1 IsNot Nothing Then
+                    Dim myResource As Object = FindResource("MyViewModelInstance")
+                    If myResource IsNot Nothing Then
                         Dim vm As VM_Main
-                        vm = TryCast(vm1, VM_Main)
+                        vm = TryCast(myResource, VM_Main)
                         If vm IsNot Nothing Then
                             vm.SpecSearch = False
                             vm.SpecDetailSearch = True
@@ -105,10 +105,10 @@ Partial Public Class MKPalette
                         End If
                     End If
                 Else
-                    Dim vm1 As Object = FindResource("MyViewModelInstance")
-                    If vm1 IsNot Nothing Then
+                    Dim myResource As Object = FindResource("MyViewModelInstance")
+                    If myResource IsNot Nothing Then
                         Dim vm As VM_Main
-                        vm = TryCast(vm1, VM_Main)
+                        vm = TryCast(myResource, VM_Main)
                         If vm IsNot Nothing Then
                             vm.SpecSearch = False
                             vm.SpecDetailSearch = True
@@ -136,10 +136,10 @@ Partial Public Class MKPalette
                     SharedVM.StatusBarViz = Visibility.Visible
                 End If
                 mk_Tabs.Margin = New Thickness(10, 32, 10, 42)
-                Dim vm1 As Object = FindResource("MyViewModelInstance")
-                If vm1 IsNot Nothing Then
+                Dim myResource As Object = FindResource("MyViewModelInstance")
+                If myResource IsNot Nothing Then
                     Dim vm As VM_Main
-                    vm = TryCast(vm1, VM_Main)
+                    vm = TryCast(myResource, VM_Main)
                     If vm IsNot Nothing Then
                         ' The NZBC tree is generated only on the first visit, while it still has
                         ' no nodes.
