@@ -425,24 +425,24 @@ Public Class ExtApp
 
     Private Sub overrideCommands(uiApp As UIApplication)
         ' ID_KEYNOTE_ELEMENT override create keynote command
-        Dim keNotElementCommand As RevitCommandId = RevitCommandId.LookupCommandId("ID_KEYNOTE_ELEMENT")
-        Dim keNotMaterialCommand As RevitCommandId = RevitCommandId.LookupCommandId("ID_KEYNOTE_MATERIAL")
-        Dim keNotUserCommand As RevitCommandId = RevitCommandId.LookupCommandId("ID_KEYNOTE_USER")
+        Dim keynoteElementCommand As RevitCommandId = RevitCommandId.LookupCommandId("ID_KEYNOTE_ELEMENT")
+        Dim keynoteMaterialCommand As RevitCommandId = RevitCommandId.LookupCommandId("ID_KEYNOTE_MATERIAL")
+        Dim keynoteUserCommand As RevitCommandId = RevitCommandId.LookupCommandId("ID_KEYNOTE_USER")
 
-        Dim KNeSet As RevitCommandId = RevitCommandId.LookupPostableCommandId(PostableCommand.KeynotingSettings)
+        Dim keynoteSettingsCommand As RevitCommandId = RevitCommandId.LookupPostableCommandId(PostableCommand.KeynotingSettings)
 
         Try
-            Dim elementKNCreateBinding1 As AddInCommandBinding = uiApp.CreateAddInCommandBinding(keNotElementCommand)
-            AddHandler elementKNCreateBinding1.BeforeExecuted, AddressOf Application_KeynoteBindingBeforeExecute
+            Dim elementBinding As AddInCommandBinding = uiApp.CreateAddInCommandBinding(keynoteElementCommand)
+            AddHandler elementBinding.BeforeExecuted, AddressOf Application_KeynoteBindingBeforeExecute
 
-            Dim elementKNCreateBinding2 As AddInCommandBinding = uiApp.CreateAddInCommandBinding(keNotMaterialCommand)
-            AddHandler elementKNCreateBinding2.BeforeExecuted, AddressOf Application_KeynoteBindingBeforeExecute
+            Dim materialBinding As AddInCommandBinding = uiApp.CreateAddInCommandBinding(keynoteMaterialCommand)
+            AddHandler materialBinding.BeforeExecuted, AddressOf Application_KeynoteBindingBeforeExecute
 
-            Dim elementKNCreateBinding3 As AddInCommandBinding = uiApp.CreateAddInCommandBinding(keNotUserCommand)
-            AddHandler elementKNCreateBinding3.BeforeExecuted, AddressOf Application_KeynoteBindingBeforeExecute
+            Dim userBinding As AddInCommandBinding = uiApp.CreateAddInCommandBinding(keynoteUserCommand)
+            AddHandler userBinding.BeforeExecuted, AddressOf Application_KeynoteBindingBeforeExecute
 
-            Dim elementKNCreateBinding4 As AddInCommandBinding = uiApp.CreateAddInCommandBinding(KNeSet)
-            AddHandler elementKNCreateBinding4.BeforeExecuted, AddressOf Application_KeynoteSettingsDiaBeforeExecuted
+            Dim settingsBinding As AddInCommandBinding = uiApp.CreateAddInCommandBinding(keynoteSettingsCommand)
+            AddHandler settingsBinding.BeforeExecuted, AddressOf Application_KeynoteSettingsDiaBeforeExecuted
         Catch ex As Exception
 
         End Try

@@ -65,8 +65,8 @@ Partial Public Class MKPalette
                     ' Runs before SelectedSpecGUID is reassigned below, so the snap file is
                     ' exported for the specification of the document being left. After login
                     ' SharedVM and myVM_VM are the same object.
-                    Dim myKE As New MKJsonUtils
-                    myKE.ExportSnapFile(SharedVM.SelectedSpecGUID)
+                    Dim jsonUtils As New MKJsonUtils
+                    jsonUtils.ExportSnapFile(SharedVM.SelectedSpecGUID)
 
 
                     Await showDocumentSpec(myVM_VM, args.Document)

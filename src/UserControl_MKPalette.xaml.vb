@@ -240,8 +240,6 @@ Partial Public Class MKPalette
                 ' selecting the placeholder does nothing.
                 If thisParentRawNodeData.GetType Is GetType(NS_SpecData.Claus) Then
 
-                    Dim thisParentKeyote = CType(thisParentRawNodeData, NS_SpecData.Claus)
-
                     Dim editFrm = New EditKeynote
                     Dim EditData = New EditKeynoteData With {.isCustomKN = False,
                                                               .KeynoteNumber = "",
@@ -475,8 +473,8 @@ Partial Public Class MKPalette
         ' The success window opens only when run returns True.
         If CloudDialog.run = True Then
             'show sucess 
-            Dim sucess = New Frm_SnapShotSucess
-            sucess.ShowDialog()
+            Dim successWindow = New Frm_SnapShotSucess
+            successWindow.ShowDialog()
         End If
 
     End Sub
